@@ -1,0 +1,56 @@
+Partial Class FormSetting
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents CheckBoxEraseBlank As System.Windows.Forms.CheckBox
+    Friend WithEvents ButtonSwBitBySetting As System.Windows.Forms.Button
+    Friend WithEvents Label5 As System.Windows.Forms.Label
+    Friend WithEvents ComboBoxSkipBadBlockMode As System.Windows.Forms.ComboBox
+    Friend WithEvents LabelSkipBadBlockMode As System.Windows.Forms.Label
+    Friend WithEvents PanelBadBlockMax As System.Windows.Forms.Panel
+    Friend WithEvents CheckBoxBadBlockMaxByPart As System.Windows.Forms.CheckBox
+    Friend WithEvents PanelSwBit As System.Windows.Forms.Panel
+    Friend WithEvents CheckBoxSwBitByPart As System.Windows.Forms.CheckBox
+    Friend WithEvents PanelIntEcc As System.Windows.Forms.Panel
+    Friend WithEvents CheckBoxIntEccEnable As System.Windows.Forms.CheckBox
+    Friend WithEvents ComboBoxIntEccMode As System.Windows.Forms.ComboBox
+    Friend WithEvents FlowLayoutPanel2 As System.Windows.Forms.FlowLayoutPanel
+    Friend WithEvents PanelOptionStop As System.Windows.Forms.Panel
+    Friend WithEvents CheckBoxStopBySwapBits As System.Windows.Forms.CheckBox
+    Friend WithEvents CheckBoxStopByGoodBlocks As System.Windows.Forms.CheckBox
+    Friend WithEvents CheckBoxStopByBadBlockCount As System.Windows.Forms.CheckBox
+    Friend WithEvents PanelEraseLast As System.Windows.Forms.Panel
+    Friend WithEvents CheckBoxEraseLast As System.Windows.Forms.CheckBox
+    Friend WithEvents CheckBoxWriteBlankBlock As System.Windows.Forms.CheckBox
+    Friend WithEvents PanelBlocks As System.Windows.Forms.Panel
+    Friend WithEvents PanelBBM As System.Windows.Forms.Panel
+    Friend WithEvents CheckBoxEraseCheckBadBlockByOne As System.Windows.Forms.CheckBox
+    Friend WithEvents ComboBoxEraseLastCount As System.Windows.Forms.ComboBox
+    Friend WithEvents FlowLayoutPanel3 As System.Windows.Forms.FlowLayoutPanel
+    Friend WithEvents Label3 As System.Windows.Forms.Label
+    Friend WithEvents TextBoxSwByte As System.Windows.Forms.TextBox
+    Friend WithEvents TextBoxSwBit As System.Windows.Forms.TextBox
+    Friend WithEvents PanelOptionStopByCId As System.Windows.Forms.Panel
+    Friend WithEvents CheckBoxStopByCId As System.Windows.Forms.CheckBox
+    Friend WithEvents PanelAutoMode As System.Windows.Forms.Panel
+    Friend WithEvents rbtFlowNewProgram As System.Windows.Forms.RadioButton
+    Friend WithEvents rbtFlowQcVerify As System.Windows.Forms.RadioButton
+    Friend WithEvents rbtFlowReProgram As System.Windows.Forms.RadioButton
+    Friend WithEvents CheckBoxStopByNgCont As System.Windows.Forms.CheckBox
+    Friend WithEvents ComboBoxStopByNgContMax As System.Windows.Forms.ComboBox
+    Friend WithEvents PanelProgramRetry As System.Windows.Forms.Panel
+    Friend WithEvents CheckBoxProgramRetry As System.Windows.Forms.CheckBox
+    Friend WithEvents ComboBoxProgramRetryCount As System.Windows.Forms.ComboBox
+    Friend WithEvents GroupBoxOtp As System.Windows.Forms.GroupBox
+    Friend WithEvents FlowLayoutPanel4 As System.Windows.Forms.FlowLayoutPanel
+    Friend WithEvents PanelSetOtp As System.Windows.Forms.Panel
+    Friend WithEvents LabelSetOtpKey As System.Windows.Forms.Label
+    Friend WithEvents TextBoxSetOtpSize As System.Windows.Forms.TextBox
+    Friend WithEvents TextBoxSetOtpAddr As System.Windows.Forms.TextBox
+    Friend WithEvents LabelSetOtpSize As System.Windows.Forms.Label
+    Friend WithEvents LabelSetOtpAddr As System.Windows.Forms.Label
+    Friend WithEvents TextBoxSetOtpKey As System.Windows.Forms.TextBox
+    Friend WithEvents ComboBoxSetOtpMode As System.Windows.Forms.ComboBox
+    Friend WithEvents LabelSetOtpMode As System.Windows.Forms.Label
+    Friend WithEvents PanelAccessOtp As System.Windows.Forms.Panel
+    Friend WithEvents CheckBoxAccessOtp As System.Windows.Forms.CheckBox
+End Class
