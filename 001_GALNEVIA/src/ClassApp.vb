@@ -6,7 +6,6 @@ Partial Class ClassFlash
     Private mRep As ModuleDLL.gReportStructure, mDev As ModuleDLL.gDeviceStructure, mOpt As ModuleDLL.gOptionStructure
     Private mAppIni As ModuleApp.AppIniStructure
 
-    Public Delegate Sub ReportFlashEventHandler(ByVal rep As String)
 
 #Region "App Operation"
     Private Function VerifyOtpKeyAndCheckLock() As Boolean

@@ -5,7 +5,6 @@ Partial Friend Class ClassFlash
 
 #Region "Define"
 
-    Private Property clsDll As UP2013DLL.ClassDll
 
 #End Region
 

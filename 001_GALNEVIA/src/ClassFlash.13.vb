@@ -12,7 +12,6 @@ Partial Friend Class ClassFlash
 #Region "Define"
 
     'Callara Property -----------------------------------
-    Private Property clsDll As UP2013DLL.ClassDll
 
     'Common
 

@@ -4,7 +4,6 @@ Imports UP2013Module.ModuleDLL
 Partial Friend Class ClassFlash
 
 #Region "Global Variable"
-    Private Property clsDll As UP2013DLL.ClassDll
 
 #End Region
 

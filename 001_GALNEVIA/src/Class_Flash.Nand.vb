@@ -7,7 +7,6 @@ Imports PrjFunc = GALNEVIA.modPrj.PrjFunc
 
 Partial Class ClassFlash
 
-    Private Property clsDll As UP2013DLL.ClassDll                                                                           '引用DLL函数类
 
 
 #Region "Nand检测坏块"

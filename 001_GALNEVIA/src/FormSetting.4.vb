@@ -4,14 +4,6 @@ Partial Public Class FormSetting
     Inherits System.Windows.Forms.Form
 
     ''' <summary>
-    ''' This is -1 when nothing is selected.
-    ''' </summary>
-    Public ReadOnly Property ProNo As Integer
-        Get
-            Return ComboBoxProNo.SelectedIndex
-        End Get
-    End Property
-    ''' <summary>
     ''' Copies mAppIni into the controls. Out-of-range fields are reset inside mAppIni itself, so
     ''' the structure changes as a side effect. The variant checks by gcAppName come after the base
     ''' load and override it, so later blocks win over earlier ones.
@@ -258,7 +250,7 @@ Partial Public Class FormSetting
         CheckBoxBadBlockMaxByPart.Checked = mAppIni.BadBlockMaxByPart
         If mOpt.FileName IsNot Nothing Then
             ' Only the first file name is checked. The ".SMT" match ignores case.
-            If UCase(Right(mOpt.FileName(0), 4)) = ".SMT" Then
+            If UCase(Strings.Right(mOpt.FileName(0), 4)) = ".SMT" Then
                 CheckBoxBadBlockMaxByPart.Enabled = True
             Else
                 CheckBoxBadBlockMaxByPart.Enabled = False

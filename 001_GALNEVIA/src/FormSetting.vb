@@ -17,7 +17,6 @@ Partial Public Class FormSetting
     Friend WithEvents CheckBoxCheckBadBlockByOne As CheckBox
 
     'send message to mainform
-    Public Event ReportAppEvent As ReportAppEventHandler
     ''' <summary>
     ''' The fields below start as Nothing, False or 0 until code assigns them, so readers must
     ''' handle those starting values.

@@ -121,6 +121,7 @@ Module ModuleOption
         ProDravelix
         ProBranetro
         ProCalteRo
+        ElraVex
     End Enum
 
     ''' <summary>

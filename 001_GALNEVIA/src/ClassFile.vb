@@ -1,0 +1,3 @@
+''' <summary>File helper of ClassSpiNand; it only creates it.</summary>
+Friend Class ClassFile
+End Class
