@@ -492,9 +492,9 @@ Partial Class ClassFlash
                         br = bufferLen
                         mdBadList(j).Add(Hex(br))
                         If mRep.MassMode = True Then
-                            SaveLogSite(mRep.AppId, "适配器#" & (j + 1).ToString & ": 跳过坏块, 在块 " & br & "(" + Hex(br) + "h/0x" + Hex(br * mDev.SizeNandBlock(ceNo)) + ").")
+                            ModuleOption.SaveLogSite(mRep.AppId, "适配器#" & (j + 1).ToString & ": 跳过坏块, 在块 " & br & "(" + Hex(br) + "h/0x" + Hex(br * mDev.SizeNandBlock(ceNo)) + ").", mOpt.LogPath)
                         Else
-                            SaveLogNormal("适配器#" & (j + 1).ToString & ": 跳过坏块, 在块 " & br & "(" + Hex(br) + "h/0x" + Hex(br * mDev.SizeNandBlock(ceNo)) + ").")
+                            ModuleOption.SaveLogNormal("适配器#" & (j + 1).ToString & ": 跳过坏块, 在块 " & br & "(" + Hex(br) + "h/0x" + Hex(br * mDev.SizeNandBlock(ceNo)) + ").", mOpt.LogPath)
                         End If
                         ' The alarm fires once, when the third bad block of that socket is found.
                         ' Every bad block is still logged.

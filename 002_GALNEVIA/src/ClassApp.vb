@@ -10,7 +10,6 @@ Partial Friend Class ClassFlash
     Dim mOpt As gOptionStructure
     Dim mAppIni As AppIniStructure
 
-    Public Delegate Sub ReportFlashEventHandler(ByVal rep As String)
 
     ''' <summary>
     ''' Fills one Buffer&lt;chip&gt;.buf per chip select with random test data, one block at a time,

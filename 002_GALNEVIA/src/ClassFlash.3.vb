@@ -447,7 +447,7 @@ Partial Class ClassFlash
         'Program
         If isOk And mAppIni.Program Then
             isOk = SpiNandUnlock(mRep.Md, mAppIni.IntEccEnable)
-            isOk = WriteNand(mAppIni.ProgramVerify, mAppIni.AccessUserBlocks)
+            isOk = WriteNand_MHF(mAppIni.ProgramVerify, mAppIni.AccessUserBlocks)
             If isOk Then
                 ' SkipBadBlockMode 2 skips WriteNandAllBadBlock. The same mode makes ReadFlash use
                 ' the all-blocks read and verify.

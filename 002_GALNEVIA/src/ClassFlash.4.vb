@@ -33,7 +33,7 @@ Partial Friend Class ClassFlash
             ' The configured internal ECC setting is applied again before writing, since the scan
             ' used False.
             If mRes Then mRes = SpiNandUnlock(mRep.Md, mAppIni.IntEccEnable)
-            If mRes Then mRes = WriteNand(mAppIni.ProgramVerifyOnce, mAppIni.AccessUserBlocks)
+            If mRes Then mRes = WriteNand_MHF(mAppIni.ProgramVerifyOnce, mAppIni.AccessUserBlocks)
             If mRes And mAppIni.VerifyOnce Then
                 ' Verify applies the configured unlock again after writing.
                 If mRes Then mRes = SpiNandUnlock(mRep.Md, mAppIni.IntEccEnable)

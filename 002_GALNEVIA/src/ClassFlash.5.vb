@@ -7,7 +7,6 @@ Partial Friend Class ClassFlash
 
 #Region "Pub-Vars"
 
-    Private Property clsDll As UP2013DLL.ClassDll
 
 #End Region
 

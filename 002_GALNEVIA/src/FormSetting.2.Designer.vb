@@ -1,5 +1,21 @@
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
 Partial Class FormSetting
     Inherits System.Windows.Forms.Form
+
+    Private components As System.ComponentModel.IContainer
+    Friend WithEvents PanelCheckBadBlock As Panel
+    Friend WithEvents PanelVerify As Panel
+    Friend WithEvents PanelEraseLast As Panel
+    Friend WithEvents PanelSkipBadBlockMode As Panel
+    Friend WithEvents Panel1 As Panel
+    Friend WithEvents PanelIntEcc As Panel
+    Friend WithEvents ComboBoxIntEccMode As ComboBox
+    Friend WithEvents PanelSwBit As Panel
+    Friend WithEvents ButtonSwBitBySetting As Button
+    Friend WithEvents Label5 As Label
+    Friend WithEvents PanelBadBlockMax As Panel
+    Friend WithEvents FlowLayoutPanel2 As FlowLayoutPanel
+    Friend WithEvents PanelOptionStop As Panel
 
     Friend WithEvents TabControlAlgo As TabControl
     Friend WithEvents TabPageAuto As TabPage

@@ -114,6 +114,7 @@ Module ModuleOption
         ProDravelix
         ProBranetro
         ProCalteRo
+        ElraVex
     End Enum
 
 

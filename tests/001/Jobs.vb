@@ -1,48 +1,9 @@
 Imports UP2013DLL
-Imports UP2013Module.ModuleDLL
-
-<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
-
-''' <summary>Runs a job of part 001 through its ClassApp as the example host does, on a 16-block chip in two sockets.</summary>
-Public Class Part001
-    Public Dev As gDeviceStructure = Example.Host.LoadDevice(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "devices.txt"), "W25N01GV-16")
-    Public Opt As gOptionStructure
-    Public Reports As New List(Of String)
-    Public App As Object
-
-    Public Sub New()
-        Dim work As String = Path.Combine(Path.GetTempPath(), "galnevia-test-" & Guid.NewGuid().ToString("N"))
-        Opt = Example.Host.MakeOpt("GALNEVIA", work, Dev)
-        ClassDll.Sockets = Nothing : ClassDll.EmptyMask = 0
-        App = Example.Host.CreateApp(GetType(GALNEVIA.ClassApp).Assembly, Dev, Opt, AddressOf Add)
-    End Sub
-
-    Private Sub Add(r As String)
-        SyncLock Reports
-            Reports.Add(r)
-        End SyncLock
-    End Sub
-
-    Public Function Run(job As String) As List(Of String)
-        Reports.Clear()
-        App.ThreadDowork(job)
-        Return Reports
-    End Function
-
-    ''' <summary>The socket results of the last report: 1 passed, 0 failed.</summary>
-    Public Function Results() As Integer()
-        Return Reports.Last().Split({"//"}, StringSplitOptions.None)(2).Split({"++"}, StringSplitOptions.None).Select(Function(s) CInt(s)).ToArray()
-    End Function
-
-    Public Function Said(text As String) As Boolean
-        Return Reports.Any(Function(r) r.Contains(text))
-    End Function
-End Class
 
 Public Class CheckIdTests
     <Fact>
     Public Sub CheckIdFindsTheChipsOfTheSelectedDevice()
-        Dim p As New Part001()
+        Dim p As New Part()
         p.Run("CheckId")
         Assert.True(p.Said("Readed correct device MID=EF, DID=AA21"))
         Assert.Equal({1, 1}, p.Results().Take(2).ToArray())
@@ -50,7 +11,7 @@ Public Class CheckIdTests
 
     <Fact>
     Public Sub CheckIdFailsASocketWhoseChipHasAnotherId()
-        Dim p As New Part001()
+        Dim p As New Part()
         ClassDll.Sockets(1).Id = {&HC8, &HF1, &H0}
         p.Run("CheckId")
         Assert.Equal(1, p.Results()(0))
