@@ -329,12 +329,12 @@ Partial Public Class FormSetting
         End Get
     End Property
 
-    Private Sub FormSetting_Activated(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub FormSetting_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Activated
         ' Clearing this on activation makes a close without a button be reported as [X].
         mFormCloseType = "" 'A06
     End Sub
 
-    Private Sub FormSetting_Closed(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub FormSetting_Closed(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Closed
         Dim info As String
 
         info = Lang("关闭窗口", "Closed window") & " [" & Me.Text & "] "

@@ -16,7 +16,7 @@ Imports UP2013Module.ModuleDLL
 Partial Public Class FormSetting
     Inherits System.Windows.Forms.Form
 
-    Private Sub FormSetting_Load(sender As Object, e As EventArgs)
+    Private Sub FormSetting_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         ' mBusy stays True until the end of FormSetting_Shown, so the programmatic SelectTab calls
         ' during load and authentication never raise the disclaimer prompt in
         ' TabControlAlgo_Selecting.
@@ -158,7 +158,7 @@ Partial Public Class FormSetting
         PanelAutoMode.Enabled = (InStr(mShowType, "Auto") > 0)
     End Sub
 
-    Private Sub FormSetting_Shown(sender As Object, e As EventArgs)
+    Private Sub FormSetting_Shown(sender As Object, e As EventArgs) Handles MyBase.Shown
         Dim s1 As String = Lang("打开窗口 [" & Text & "] ", "Open Window [" & Text & "] ")
         'ShowType
         If InStr(mShowType, "Setting") > 0 Then

@@ -437,7 +437,7 @@ Partial Public Class FormSetting
         mBusy = False
     End Sub
 
-    Private Sub CheckBoxReadUid_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub CheckBoxReadUid_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles CheckBoxReadUid.CheckedChanged
         If mBusy Then Exit Sub
         mBusy = True
         Dim TextMsg As String = ""

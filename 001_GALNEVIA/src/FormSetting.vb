@@ -36,13 +36,14 @@ Partial Public Class FormSetting
     Private mShowType As String
 
     ''' <summary>
-    ''' mBusy starts as False.
+    ''' mBusy starts as True, so the guarded handlers stay quiet while InitializeComponent sets the
+    ''' controls; FormSetting_Shown clears it.
     ''' </summary>
-    Private mBusy As Boolean
+    Private mBusy As Boolean = True
     Private mAppIni As ModuleApp.AppIniStructure
     Private mTipType As String
     Private mFormCloseType As String
     Private mShowAbout As Boolean
     Private mCheckAppRmi As Integer
-    Private frmMsg As FormMsgBox
+    Private frmMsg As New FormMsgBox
 End Class
