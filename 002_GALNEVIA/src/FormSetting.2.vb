@@ -20,9 +20,10 @@ Partial Public Class FormSetting
     ''' <summary>
     ''' Re-entrancy guard. Setting a control's Checked or SelectedIndex inside a handler raises that
     ''' control's event again, and the guarded handlers return at once while this is True, so a
-    ''' revert never prompts a second time.
+    ''' revert never prompts a second time. It starts True, so they also stay quiet while
+    ''' InitializeComponent sets the controls; FormSetting_Load clears it.
     ''' </summary>
-    Private mBusy As Boolean
+    Private mBusy As Boolean = True
     Private mAppIni As AppIniStructure
 
     Friend WithEvents CheckBoxProgram As System.Windows.Forms.CheckBox
