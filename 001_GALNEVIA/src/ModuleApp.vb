@@ -187,10 +187,9 @@ Module ModuleApp
             buff(i) = "[SetOtp]" : i += 1
             buff(i) = "SetOtpLock=" & a.SetOtpLock : i += 1
             buff(i) = "SetOtpMode=" & a.SetOtpMode : i += 1
-            ' SetOtpKey must not be Nothing. Select on a null array throws, the catch returns
-            ' False and no file is written. Hex gives no leading zero, so &H0A is stored as "A",
-            ' which ReadAppIni still accepts.
-            buff(i) = "SetOtpKey=" & String.Join(",", a.SetOtpKey.Select(Function(b1) Hex(b1))) : i += 1
+            ' SetOtpKey is Nothing for every app but the OTP one; it is then written empty. Hex
+            ' gives no leading zero, so &H0A is stored as "A", which ReadAppIni still accepts.
+            buff(i) = "SetOtpKey=" & String.Join(",", If(a.SetOtpKey, New Byte() {}).Select(Function(b1) Hex(b1))) : i += 1
             buff(i) = "SetOtpAddr=" & a.SetOtpAddr : i += 1
             buff(i) = "SetOtpSize=" & a.SetOtpSize : i += 1
 
