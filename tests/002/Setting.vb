@@ -1,0 +1,48 @@
+Imports System.Windows.Forms
+
+Public Class SettingTests
+    <Fact>
+    Public Sub OkWritesAChangedValueToTheIniFile()
+        Dim d As New Dialog("AutoProgram")
+        d.Run(Sub(x) x.Find(Of ComboBox)("ComboBadBlockMaxCound").Text = "5", Sub(x) x.Click("ButtonOk"))
+        Assert.True(d.Ok)
+        Assert.Contains("BadBlockMaxCound=5", File.ReadAllLines(d.IniFile))
+    End Sub
+
+    <Fact>
+    Public Sub ARefusedValueKeepsTheFormOpenAndWritesNothing()
+        Dim d As New Dialog("AutoProgram")
+        Dim stillOpen As Boolean
+        d.Run(Sub(x) x.Find(Of CheckBox)("CheckBoxStopByBadBlockCount").Checked = True,
+              Sub(x) x.Find(Of ComboBox)("ComboBadBlockMaxCound").Text = "100",
+              Sub(x) x.Click("ButtonOk"),
+              Sub(x) stillOpen = x.Form.Visible)
+        Assert.True(stillOpen)
+        Assert.False(d.Ok)
+        Assert.Contains(d.Boxes, Function(b) b.Contains("设置错误在"))
+        Assert.False(File.Exists(d.IniFile))
+    End Sub
+
+    <Fact>
+    Public Sub CancelClosesWithoutWriting()
+        Dim d As New Dialog("AutoProgram")
+        d.Run(Sub(x) x.Find(Of ComboBox)("ComboBadBlockMaxCound").Text = "5", Sub(x) x.Click("ButtonCancel"))
+        Assert.False(d.Ok)
+        Assert.False(d.Form.Visible)
+        Assert.False(File.Exists(d.IniFile))
+    End Sub
+
+    <Fact>
+    Public Sub ReProgramSettingChoosesEraseBeforeProgram()
+        Dim d As New Dialog("AutoProgram")
+        ' 5 bad blocks at most: the device default of 20 is more than half of the 16 blocks.
+        d.Run(Sub(x) x.Find(Of ComboBox)("ComboBadBlockMaxCound").Text = "5",
+              Sub(x) x.Click("ButtonNewProgramSetting"), Sub(x) x.Click("ButtonReProgramSetting"), Sub(x) x.Click("ButtonOk"))
+        Dim ini() As String = File.ReadAllLines(d.IniFile)
+        Assert.Contains("Blank=False", ini)
+        Assert.Contains("EraseAll=True", ini)
+        Assert.Contains("EraseCheckBadBlock=True", ini)
+        Assert.Contains("Program=True", ini)
+        Assert.Contains("Verify=True", ini)
+    End Sub
+End Class
