@@ -1,6 +1,6 @@
 ' Example host: does the part of the programmer's host program (which can't be had) that starts a
 ' plug-in: device from the device list, options, buffer, ClassApp or FormSetting, reports.
-'   Example.exe <GALNEVIA.dll of a part> <job | Setting [show type]> [data file]
+'   Example.exe <GALNEVIA.dll of a part> <job[+job…] | Setting [show type]> [data file]
 Imports System.Reflection
 Imports UP2013Module.ModuleDLL
 
@@ -46,13 +46,16 @@ Public Module Host
         Return o
     End Function
 
-    ''' <summary>Turns the data file into the buffer the plug-in reads: Buffer0.buf (whole blocks, FF filled) and Buffer0.par.</summary>
+    ''' <summary>Turns the data file into the buffer the plug-in reads: Buffer0.buf, pages of main and spare bytes with the file's bytes in the main areas and FF elsewhere, in whole blocks, and Buffer0.par.</summary>
     Public Sub MakeBuffer(dataFile As String, opt As gOptionStructure, dev As gDeviceStructure)
         Dim data() As Byte = File.ReadAllBytes(dataFile)
-        Dim block As Integer = dev.SizeNandBlock(0)
-        Dim size As Long = Math.Max(1, (data.Length + block - 1) \ block) * CLng(block)
+        Dim main As Integer = dev.SizeNandMain(0), page As Integer = dev.SizeNandPage(0), block As Integer = dev.SizeNandBlock(0)
+        Dim pages As Integer = Math.Max(1, (data.Length + main - 1) \ main)
+        Dim size As Long = ((CLng(pages) * page + block - 1) \ block) * block
         Dim buf() As Byte = Enumerable.Repeat(CByte(&HFF), CInt(size)).ToArray()
-        Array.Copy(data, buf, data.Length)
+        For p As Integer = 0 To pages - 1
+            Array.Copy(data, p * main, buf, p * page, Math.Min(main, data.Length - p * main))
+        Next
         Dim sum As Long = buf.Sum(Function(b) CLng(b))
         File.WriteAllBytes(opt.BufferPath & "\Buffer0.buf", buf)
         File.WriteAllLines(opt.BufferPath & "\Buffer0.par", {dev.Manu & "," & dev.Device & ",File," & "1," & Hex(sum), "0,0,0," & Hex(size) & "," & Hex(sum)})
@@ -77,7 +80,7 @@ Public Module Host
 
     Public Function Main(args() As String) As Integer
         If args.Length < 2 Then
-            Console.WriteLine("usage: Example.exe <GALNEVIA.dll> <job | Setting [show type]> [data file]")
+            Console.WriteLine("usage: Example.exe <GALNEVIA.dll> <job[+job...] | Setting [show type]> [data file]")
             Return 2
         End If
         Dim asm As Assembly = Assembly.LoadFrom(Path.GetFullPath(args(0)))
@@ -108,7 +111,10 @@ Public Module Host
             app.Cancel = True
             t.Join()
         Else
-            app.ThreadDowork(args(1))
+            ' Jobs joined by "+" run one after the other on the same chips, e.g. ProgramFlash+VerifyFlash.
+            For Each job As String In args(1).Split("+"c)
+                app.ThreadDowork(job)
+            Next
         End If
         Return 0
     End Function

@@ -26,14 +26,16 @@ Namespace UP2013DLL
             SyncLock rnd
                 rnd.NextBytes(Uid)
             End SyncLock
-            Dim uidPage(PageSize - 1) As Byte
+            ' The unique ID sits on OTP page 6 as 16 copies of itself and its complement; the
+            ' other OTP pages are blank.
+            Dim uidPage() As Byte = Enumerable.Repeat(CByte(&HFF), PageSize).ToArray()
             For slot As Integer = 0 To 15
                 For k As Integer = 0 To 15
                     uidPage(slot * 32 + k) = Uid(k)
                     uidPage(slot * 32 + 16 + k) = CByte(Uid(k) Xor &HFF)
                 Next
             Next
-            Otp(0) = uidPage
+            Otp(6) = uidPage
         End Sub
 
         Public ReadOnly Property OtpMode As Boolean
@@ -48,8 +50,9 @@ Namespace UP2013DLL
                 If Not Otp.ContainsKey(CInt(pageNo)) Then Otp(CInt(pageNo)) = Enumerable.Repeat(CByte(&HFF), PageSize).ToArray()
                 Return Otp(CInt(pageNo))
             End If
-            Dim blk As Integer = CInt(pageNo \ PagesPerBlock)
-            If blk < 0 OrElse blk >= Blocks Then Return Nothing
+            ' Address bits above the chip's size are not decoded: the address wraps around.
+            Dim blk As Integer = CInt((pageNo \ PagesPerBlock) Mod Blocks)
+            If blk < 0 Then Return Nothing
             If Data(blk) Is Nothing Then
                 If Not forWrite Then Return Enumerable.Repeat(CByte(&HFF), PageSize).ToArray()
                 Data(blk) = Enumerable.Repeat(CByte(&HFF), PageSize * PagesPerBlock).ToArray()
@@ -68,13 +71,13 @@ Namespace UP2013DLL
                 If col + i >= PageSize Then Exit For
                 p(col + i) = p(col + i) And dat(i)
             Next
-            If Not OtpMode Then Array.Copy(p, 0, Data(CInt(pageNo \ PagesPerBlock)), CInt(pageNo Mod PagesPerBlock) * PageSize, PageSize)
+            If Not OtpMode Then Array.Copy(p, 0, Data(CInt((pageNo \ PagesPerBlock) Mod Blocks)), CInt(pageNo Mod PagesPerBlock) * PageSize, PageSize)
             Return True
         End Function
 
         Public Function EraseBlock(blk As Long) As Boolean
-            If blk < 0 OrElse blk >= Blocks Then Return False
-            Data(CInt(blk)) = Nothing
+            If blk < 0 Then Return False
+            Data(CInt(blk Mod Blocks)) = Nothing
             Return True
         End Function
 

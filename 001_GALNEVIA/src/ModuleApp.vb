@@ -523,20 +523,21 @@ a1:
                 a.SkipBadBlockMode = 1
             End If
 
+            ' Every app reads the key, since AccessOtp is on by default for all of them.
+            ss = GetS("SetOtpKey", Buff)
+            ' A missing, "0" or empty value falls back to an eight-byte key.
+            If init Or ss = "0" Or ss.Length = 0 Then
+                Dim bk() As Byte = {&H0, &H0, &H0, &H0, &H0, &H0, &H0, &H0}
+                a.SetOtpKey = bk
+            Else
+                ' Each comma-separated part is parsed as hex, e.g. "1A,B" gives {&H1A, &H0B}.
+                ' An empty part or a value above FF throws and ends the load. The key length
+                ' is kept as written and not checked.
+                a.SetOtpKey = ss.Split(",").Select(Function(c) CByte("&H" & c)).ToArray
+            End If
             If InStr(gcAppName, "SpiNAND_UID_KEY_OTP_PRT_XTX") > 0 Then
                 ss = GetS("SetOtpLock", Buff) : If init Or ss = "0" Then a.SetOtpLock = True Else a.SetOtpLock = CBool(ss)
                 ss = GetS("SetOtpMode", Buff) : If init Or ss = "0" Then a.SetOtpMode = 0 Else a.SetOtpMode = CInt(ss)
-                ss = GetS("SetOtpKey", Buff)
-                ' A missing, "0" or empty value falls back to an eight-byte key.
-                If init Or ss = "0" Or ss.Length = 0 Then
-                    Dim bk() As Byte = {&H0, &H0, &H0, &H0, &H0, &H0, &H0, &H0}
-                    a.SetOtpKey = bk
-                Else
-                    ' Each comma-separated part is parsed as hex, e.g. "1A,B" gives {&H1A, &H0B}.
-                    ' An empty part or a value above FF throws and ends the load. The key length
-                    ' is kept as written and not checked.
-                    a.SetOtpKey = ss.Split(",").Select(Function(c) CByte("&H" & c)).ToArray
-                End If
                 ss = GetS("SetOtpAddr", Buff) : If init Or ss = "0" Then a.SetOtpAddr = 0 Else a.SetOtpAddr = CInt(ss)
                 ss = GetS("SetOtpSize", Buff) : If init Or ss = "0" Then a.SetOtpSize = 0 Else a.SetOtpSize = CInt(ss)
                 ' Mode, address and size read just above are always replaced here. So of the OTP
