@@ -95,6 +95,9 @@ Namespace UP2013DLL
         ''' <summary>Sockets that hold no chip (a bit per socket); set only by tests.</summary>
         Public Shared EmptyMask As Integer
 
+        ''' <summary>A touch check takes as long as a round trip to the programmer.</summary>
+        Private Const TouchPollMs As Integer = 20
+
         Private mDev As gDeviceStructure, mOpt As gOptionStructure
         Private mMd As Integer = 1
         Private mFrame As New List(Of Byte), mReads As Integer, mInFrame As Boolean
@@ -482,6 +485,7 @@ Namespace UP2013DLL
         ''' <summary>touchOk: the sockets that hold a chip.</summary>
         Public Function CheckTouch(ByRef errDetail As String, ByRef touchOk As Integer, ByVal noWaitMask As Integer) As gRes
             If Cancel Then Return gRes.Cancel
+            Threading.Thread.Sleep(TouchPollMs)
             touchOk = Present(&HFF)
             Return gRes.OK
         End Function
@@ -489,6 +493,7 @@ Namespace UP2013DLL
         ''' <summary>The operator takes the chips out and puts fresh blank ones in for the next cycle: touchOk is 0.</summary>
         Public Function CheckUnTouch(ByRef errDetail As String, ByRef touchOk As Integer, ByRef noWaitMask As Integer) As gRes
             If Cancel Then Return gRes.Cancel
+            Threading.Thread.Sleep(TouchPollMs)
             InsertChips(True)
             touchOk = 0
             Return gRes.OK

@@ -487,7 +487,6 @@ Partial Class ClassFlash
                     If mBBT(j * blockSum + bufferLen) = 0 Then
                         ceRow(j) = bufferLen
                         ceColumn(j) = bufferLen * block
-                        Exit For
                     Else
                         br = bufferLen
                         mdBadList(j).Add(Hex(br))

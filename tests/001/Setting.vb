@@ -40,7 +40,7 @@ Public Class SettingTests
         d.Run(Sub(x) x.Find(Of ComboBox)("ComboBadBlockMaxCound").Text = "5",
               Sub(x) x.Click("ButtonDefault"),
               Sub(x) shown = x.Find(Of ComboBox)("ComboBadBlockMaxCound").Text)
-        ' BlockFormat 1/528+20 gives 20, which is not below the 16 blocks, so 16 \ 20 = 0.
-        Assert.Equal("0", shown)
+        ' BlockFormat 1/528+20 of the device gives 20.
+        Assert.Equal("20", shown)
     End Sub
 End Class

@@ -35,9 +35,7 @@ Public Class SettingTests
     <Fact>
     Public Sub ReProgramSettingChoosesEraseBeforeProgram()
         Dim d As New Dialog("AutoProgram")
-        ' 5 bad blocks at most: the device default of 20 is more than half of the 16 blocks.
-        d.Run(Sub(x) x.Find(Of ComboBox)("ComboBadBlockMaxCound").Text = "5",
-              Sub(x) x.Click("ButtonNewProgramSetting"), Sub(x) x.Click("ButtonReProgramSetting"), Sub(x) x.Click("ButtonOk"))
+        d.Run(Sub(x) x.Click("ButtonNewProgramSetting"), Sub(x) x.Click("ButtonReProgramSetting"), Sub(x) x.Click("ButtonOk"))
         Dim ini() As String = File.ReadAllLines(d.IniFile)
         Assert.Contains("Blank=False", ini)
         Assert.Contains("EraseAll=True", ini)

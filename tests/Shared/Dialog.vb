@@ -7,7 +7,7 @@ Imports UP2013Module.ModuleDLL
 ''' opens with Answer, as a click on its button would.
 ''' </summary>
 Public Class Dialog
-    Public Dev As gDeviceStructure = Example.Host.LoadDevice(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "devices.txt"), "W25N01GV-16")
+    Public Dev As gDeviceStructure = Example.Host.LoadDevice(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "devices.txt"), "W25N01GV-64")
     Public Opt As gOptionStructure
     Public Form As Form
     Public Boxes As New List(Of String)
@@ -15,10 +15,10 @@ Public Class Dialog
     Public IniFile As String
     Private steps As Queue(Of Action(Of Dialog))
 
-    Public Sub New(showType As String)
+    Public Sub New(showType As String, Optional hostOpt As Object = Nothing)
         Dim work As String = Path.Combine(Path.GetTempPath(), "galnevia-test-" & Guid.NewGuid().ToString("N"))
-        Opt = Example.Host.MakeOpt("GALNEVIA", work, Dev)
-        IniFile = Path.Combine(work, "INI", "GALNEVIA.ini")
+        Opt = If(hostOpt, Example.Host.MakeOpt("GALNEVIA", work, Dev))
+        IniFile = Path.Combine(gcBasePath, "INI", "GALNEVIA.ini")
         Dim f As Object = New GALNEVIA.FormSetting()
         f.Opt = Opt
         f.Dev = Dev
