@@ -311,9 +311,8 @@ Partial Class ClassFlash
     Private Function SpiNandUnlock(ByVal smd As Integer, ByVal eccEnable As Boolean) As Boolean
         If UCase(mDev.types) <> "SPINAND" Then Return True
         Dim bUnlocked As Boolean = False
-        ' gcAppName is tested with substrings from most to least specific. "SPINAND" is contained
-        ' in every other name, so the generic branch must stay last. A name without "SPINAND"
-        ' leaves bUnlocked False.
+        ' gcAppName is tested with substrings from most to least specific. Every other name,
+        ' "SPINAND" alone or none at all, takes the generic branch, which must stay last.
         If InStr(UCase(gcAppName), "SPINAND_ECC90") > 0 Then
             bUnlocked = SpiNandUnlock_ECC9010(smd, eccEnable)
         ElseIf InStr(UCase(gcAppName), "SPINAND_ECCB001") > 0 Then
@@ -322,7 +321,7 @@ Partial Class ClassFlash
             bUnlocked = SpiNandUnlock_ECCB011(smd, eccEnable)
         ElseIf InStr(UCase(gcAppName), "SPINAND_ECCB008") > 0 Then
             bUnlocked = SpiNandUnlock_ECCB008(smd, eccEnable)
-        ElseIf InStr(UCase(gcAppName), "SPINAND") > 0 Then
+        Else
             '-------------新的ECC/OPT设置，根据闪存IdDevNor的定义
             Dim spec As String() = {"X", "B0H19/09", "B0H18/08", "B0H11/10", "B0H01/01", "90H10/00", "B0H19/09+D0H01/00"}
             Dim sf As Integer() = New Integer(1) {}, val As Byte() = New Byte(1) {}, j As Integer

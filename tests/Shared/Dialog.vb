@@ -15,7 +15,8 @@ Public Class Dialog
     Public IniFile As String
     Private steps As Queue(Of Action(Of Dialog))
 
-    Public Sub New(showType As String, Optional hostOpt As Object = Nothing)
+    Public Sub New(showType As String, Optional hostOpt As Object = Nothing, Optional hostDev As Object = Nothing)
+        If hostDev IsNot Nothing Then Dev = hostDev
         Dim work As String = Path.Combine(Path.GetTempPath(), "galnevia-test-" & Guid.NewGuid().ToString("N"))
         Opt = If(hostOpt, Example.Host.MakeOpt("GALNEVIA", work, Dev))
         IniFile = Path.Combine(gcBasePath, "INI", "GALNEVIA.ini")

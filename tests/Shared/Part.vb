@@ -13,7 +13,8 @@ Public Class Part
     Public Work As String = Path.Combine(Path.GetTempPath(), "galnevia-test-" & Guid.NewGuid().ToString("N"))
 
     ''' <summary>With a show type, the settings dialog of that type is first confirmed with [Ok], as the host has the operator do before a job.</summary>
-    Public Sub New(Optional setting As String = Nothing, Optional dataFile As Byte() = Nothing)
+    Public Sub New(Optional setting As String = Nothing, Optional dataFile As Byte() = Nothing, Optional device As String = Nothing)
+        If device IsNot Nothing Then Dev = Example.Host.LoadDevice(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "devices.txt"), device)
         Opt = Example.Host.MakeOpt("GALNEVIA", Work, Dev)
         ClassDll.Sockets = Nothing : ClassDll.EmptyMask = 0
         If dataFile IsNot Nothing Then
@@ -21,7 +22,7 @@ Public Class Part
             Example.Host.MakeBuffer(Path.Combine(Work, "data.bin"), Opt, Dev)
         End If
         If setting IsNot Nothing Then
-            Dim d As New Dialog(setting, Opt)
+            Dim d As New Dialog(setting, Opt, Dev)
             d.Run(Sub(x) x.Click("ButtonOk"))
         End If
         App = Example.Host.CreateApp(GetType(GALNEVIA.ClassApp).Assembly, Dev, Opt, AddressOf Add)
