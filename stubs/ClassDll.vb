@@ -135,8 +135,9 @@ Namespace UP2013DLL
             Return Sockets IsNot Nothing
         End Function
 
+        ''' <summary>Reconnects to the programmer: a command frame in progress is dropped.</summary>
         Public Sub rc()
-            RaiseEvent ReportDll("rc")
+            mFrame.Clear() : mInFrame = False
         End Sub
 
         Private Function IdBytes() As Byte()
