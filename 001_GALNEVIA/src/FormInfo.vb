@@ -1,32 +1,13 @@
-''' <summary>The settings dialog's warning box: a text, an optional list, [Yes]/[Ok] and [Cancel].</summary>
+''' <summary>The settings dialog's warning box: the message box with a list, a text lock and a hideable [Ok] ([Yes]).</summary>
 Friend Class FormInfo
-    Inherits System.Windows.Forms.Form
+    Inherits FormMsgBox
 
-    Private ReadOnly TextBoxInfo As New TextBox With {.Multiline = True, .Dock = DockStyle.Fill, .ScrollBars = ScrollBars.Vertical}
     Private ReadOnly ListBoxInfo As New ListBox With {.Dock = DockStyle.Bottom, .Height = 80}
-    Private ReadOnly ButtonOk As New Button With {.Text = "OK", .DialogResult = DialogResult.OK, .Dock = DockStyle.Right}
-    Private ReadOnly ButtonCancel As New Button With {.Text = "Cancel", .DialogResult = DialogResult.Cancel, .Dock = DockStyle.Right}
 
     Public Sub New()
-        Dim panelButtons As New Panel With {.Dock = DockStyle.Bottom, .Height = 30}
-        panelButtons.Controls.Add(ButtonOk)
-        panelButtons.Controls.Add(ButtonCancel)
-        Controls.Add(TextBoxInfo)
         Controls.Add(ListBoxInfo)
-        Controls.Add(panelButtons)
-        AcceptButton = ButtonOk : CancelButton = ButtonCancel
-        StartPosition = FormStartPosition.CenterParent
         Size = New Size(520, 300)
     End Sub
-
-    Public Property Info As String
-        Get
-            Return TextBoxInfo.Text
-        End Get
-        Set(value As String)
-            TextBoxInfo.Text = value
-        End Set
-    End Property
 
     ''' <summary>The text can't be edited while Lock is set.</summary>
     Public Property Lock As Boolean
@@ -54,13 +35,6 @@ Friend Class FormInfo
         Set(value As Boolean)
             ButtonOk.Visible = value
         End Set
-    End Property
-
-    ''' <summary>True when the dialog was closed with [Ok].</summary>
-    Public ReadOnly Property Ok As Boolean
-        Get
-            Return DialogResult = DialogResult.OK
-        End Get
     End Property
 
     ''' <summary>The [Ok] button doubles as [Yes].</summary>
