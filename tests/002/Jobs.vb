@@ -81,6 +81,7 @@ Public Class JobTests
         Loop
         p.App.Cancel = True
         Assert.True(t.Join(30000))
+        Assert.True(p.Said("User Cancel"))
         Assert.True(p.Reports.Where(Function(r) r.Contains("ProgramComplete: #1=OK, #2=OK")).Count >= 2)
     End Sub
 
