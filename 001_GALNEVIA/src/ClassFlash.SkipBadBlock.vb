@@ -1,4 +1,3 @@
-Imports System.IO
 Imports UP2013Module.ModuleDLL
 
 Partial Friend Class ClassFlash

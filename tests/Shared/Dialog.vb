@@ -1,4 +1,3 @@
-Imports System.Windows.Forms
 Imports UP2013Module.ModuleDLL
 
 ''' <summary>
