@@ -252,13 +252,21 @@ Partial Class ClassFlash
                             My.Computer.FileSystem.WriteAllBytes(gcBasePath & "\BUF\OTP_RP_" & Hex00(i) & "_" & j.ToString & ".bin", bufRc, False)
                         End If
                         i += 1
-                    Loop While i <= 2
+                    Loop While ok AndAlso i <= 2
 
                 Else
                     ok = clsSpi.ReadOtpCache(j, reg3F, bufRc, bufSizeDefault)
                     ReportAlarmSdk(j, "ReadOtpCache(" & Hex(pageSizeDefault) & "h)=" & HexALL(bufRc, 0, 16, "") & "...840=" & HexALL(bufRc, &H840, 16, ""))
                     If InStr(UCase(My.Application.Info.DirectoryPath), "E:\UP848PRO\VB\") > 0 Then
                         My.Computer.FileSystem.WriteAllBytes(gcBasePath & "\BUF\OTP_RC_" & j.ToString & ".bin", bufRc, False)
+                    End If
+                End If
+                If Not ok Then
+                    mRep.Md = mRep.Md And (255 - md)
+                    ReportError(j, "Read Failed", "Read OTP Region Failed")
+                    If mRep.Md = 0 Then
+                        ReportError(Lang("读取失败", "Read Failed"), Lang("读取器件失败", "Read device Failed"))
+                        Return False
                     End If
                 End If
             Next
@@ -456,7 +464,7 @@ Public Class ClassApp
     End Property
     Public WriteOnly Property StopByAuto() As Boolean
         Set(ByVal value As Boolean)
-            clsFlash.StopByAuto = True
+            clsFlash.StopByAuto = value
         End Set
     End Property
     Public ReadOnly Property GetStopByAuto() As Boolean
@@ -509,7 +517,7 @@ Public Class ClassApp
             If ok Then mDev = clsFlash.Dev
             Return ok
         Else
-            Return False
+            Return True
         End If
     End Function
 

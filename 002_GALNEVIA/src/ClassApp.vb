@@ -427,7 +427,7 @@ Public Class ClassApp
             End If
             Return res
         Else
-            Return False
+            Return True
         End If
 
     End Function
