@@ -143,6 +143,10 @@ Partial Friend Class ClassFlash
                         For DeviceNo = 0 To mDev.Md - 1   '针对所有选中的Address
                             PrevAd = 2 ^ DeviceNo
                             If (Ad And PrevAd) <> 0 Then
+                                If BlockAddress(DeviceNo) >= SizeNandBlockSum Then
+                                    Ad = Ad And (255 - PrevAd)
+                                    Continue For
+                                End If
                                 CheckBlockRA = BlockAddress(DeviceNo)    '检查到的块号
                                 BlockAddressRA(DeviceNo) = CLng(CheckBlockRA) * SizeNandBlock
                                 ' mBBT holds one row of SizeNandBlockSum entries per socket, where
@@ -178,7 +182,7 @@ Partial Friend Class ClassFlash
                                         ReportError(Lang("校验失败", "Verify Failed"), Lang("校验器件失败", "Verify device failed") & "(EVP044)")
                                         Return False
                                     End If
-                                    Exit For
+                                    Continue For
                                 End If
                             End If
                         Next
@@ -252,6 +256,7 @@ Partial Friend Class ClassFlash
                                                         Return False
                                                     End If
                                                 End If
+                                                Ad = Ad And (255 - PrevAd)
                                             End If
                                             Exit For '跳过检查下一块 
 
@@ -336,6 +341,7 @@ Partial Friend Class ClassFlash
                         If (mRep.Md And 2 ^ DeviceNo) = 0 Then Continue For  '只有由于校验错误才会mRep.Md置0
                         '本device完成一个block,推进一个块的阶段指针⭐
                         BlockAddress(DeviceNo) += 1
+                        PrevAd = 2 ^ DeviceNo
                         If BlockAddress(DeviceNo) >= SizeNandBlockSum Then
                             ' In mode 1, a socket moving past the chip's last block fails every
                             ' socket.
