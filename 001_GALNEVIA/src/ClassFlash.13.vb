@@ -32,7 +32,7 @@ Partial Friend Class ClassFlash
     ''' </summary>
     Private Function VerifyNAND_ECC_SNA(ByVal AccessUserBlocks As Boolean, ByVal SpareDataWithEcc As Boolean) As Boolean
 
-        Dim mt, na, bt, ch As Integer
+        Dim mt, na, bt, ch, tc As Integer
         Dim vRes As gRes
         Dim pr, pg, pn As Integer
         Dim at As Integer
@@ -146,6 +146,7 @@ Partial Friend Class ClassFlash
                                     ' In ignore mode bka(s) moves in step with at, so a bad block
                                     ' is only left out of the comparison and no data shifts.
                                     na = na And (255 - mt)
+                                    bka(s) += 1
                                     bdb(s) += 1
                                     bdc(s) += 1
                                     ball(s).Add(i.ToString)
@@ -161,7 +162,7 @@ Partial Friend Class ClassFlash
                                     End If
                                 End If
                                 'Bad block in good block
-                                If mAppIni.StopByGoodBlocks And i >= mAppIni.GoodBlockStart(0) And i <= mAppIni.GoodBlockEnd(0) Then
+                                If mAppIni.StopByGoodBlocks And mBBT(s * bt2 + i) > 0 And i >= mAppIni.GoodBlockStart(0) And i <= mAppIni.GoodBlockEnd(0) Then
                                     ' A bad block inside the configured good-block range fails
                                     ' this socket. Only range index 0 is checked.
                                     na = na And (255 - mt)
@@ -175,7 +176,7 @@ Partial Friend Class ClassFlash
                                         Ff.Close() 'v3.5
                                         Return False
                                     Else
-                                        Exit For 'To next verify operation.
+                                        Continue For 'To next verify operation.
                                     End If
                                 End If
                                 'Bad block more by Set Value
@@ -189,7 +190,7 @@ Partial Friend Class ClassFlash
                                         Ff.Close() 'v3.5
                                         Return False
                                     Else
-                                        Exit For 'To next verify operation.
+                                        Continue For 'To next verify operation.
                                     End If
                                 End If
                             Next s
@@ -346,7 +347,7 @@ Partial Friend Class ClassFlash
                     ' ch counts the data blocks processed in this partition. The partition ends
                     ' after jj of them, at the chip's last block, or past ji.
                     If Sp Then
-                        ch += 1
+                        ch += 1 : tc += 1
                         If ch = jj Then ReportAlarm("Verify data blocks more than Specified Value: " & jj & "(" & Hex(jj) & "h).", False) : Exit Do
                         at += 1
                         If at = bt2 Then ReportAlarm("Verify data block at last Logic Block " & (at - 1) & "(" & Hex(at - 1) & "h).", False) : Exit Do
@@ -399,7 +400,7 @@ ExitForPartitions:
                 End If
                 ' With more than 22 entries, the first 20 are shown and then the last one. For 30
                 ' bad blocks that is entries 1 to 20 and entry 30.
-                If ball(s).Count > 22 Then r = String.Join(",", Str, 0, 20) & "..." & ball(s)(ball(s).Count - 1).ToString & "." Else r = String.Join(",", Str) & "."
+                If ball(s).Count > 22 Then r = String.Join(",", Str, 0, 20) & "..." & Str(ball(s).Count - 1) & "." Else r = String.Join(",", Str) & "."
                 If mAppIni.SkipBadBlockMode = 2 Then
                     Target = Lang("忽略芯片坏块数目共 ", "Ignore chip bad block total ")
                 Else
@@ -407,7 +408,7 @@ ExitForPartitions:
                 End If
                 ReportAlarm(s, Target & ball(s).Count.ToString & ": " & r, False)
             Next s
-            r = Lang(", 比对数据块数目共 ", "Valid data blocks total ") & ch.ToString & ""
+            r = Lang(", 比对数据块数目共 ", "Valid data blocks total ") & tc.ToString & ""
             ReportSuccess(Lang("校验成功", "Verify success"), Lang("校验器件成功", "Verify device success.") & r)
         Catch ex As Exception
             ' Any exception fails every socket and the whole verify.
