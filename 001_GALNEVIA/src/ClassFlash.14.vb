@@ -162,12 +162,12 @@ Partial Friend Class ClassFlash
             txt = "缓冲区校验码 " & mOpt.ChecksumValue(SN)
             ReportAlarm(txt, False)
 
-            ReportSuccess("读取完成", "已读取器件数据共:" & SizeBlockSum.ToString & _
-                          "块, 速率:" & Format(SizeBlock * SizeBlockSum \ 1024 \ 1024 / ((My.Computer.Clock.TickCount - mRep.Times) / 1000), "#0.00") & "MB/s")
+            ReportSuccess("读取完成", "已读取器件数据共:" & totalBlock.ToString & _
+                          "块, 速率:" & Format(CLng(SizeBlock) * totalBlock \ 1024 \ 1024 / ((My.Computer.Clock.TickCount - mRep.Times) / 1000), "#0.00") & "MB/s")
 
         Catch ex As Exception
             If Not fw Is Nothing Then
-                fw.Flush()
+                If fw.CanWrite Then fw.Flush()
                 fw.Close()
             End If
             mRep.Md = 0
@@ -241,7 +241,7 @@ Partial Friend Class ClassFlash
             Next block
             fr.Close()
 
-            Dim txtblock As String = ", 有效数据共:" & SizeBlockSum.ToString & "块, 速率:" & Format(SizeBlock * SizeBlockSum \ 1024 \ 1024 / ((My.Computer.Clock.TickCount - mRep.Times) / 1000), "#0.00") & "MB/s"
+            Dim txtblock As String = ", 有效数据共:" & totalBlock.ToString & "块, 速率:" & Format(CLng(SizeBlock) * totalBlock \ 1024 \ 1024 / ((My.Computer.Clock.TickCount - mRep.Times) / 1000), "#0.00") & "MB/s"
 
             ReportSuccess(Lang("校验成功", "Verify success"), Lang("校验器件成功", "Verify device success.") & txtblock)
 
@@ -353,10 +353,9 @@ Partial Friend Class ClassFlash
             '==== Decode Part Table
             Dim maxBlockNum As Integer = mDev.SizeNandBlockSum(0) - 1
 
-            ' Entries are read in steps of 16. If the file length is not a multiple of 16 and no
-            ' terminator entry comes first, the last entry runs past the array and ends in the
-            ' Catch as EPT00.
-            For i = 0 To tableBuffer.Length - 1 Step 16
+            ' Entries are read in steps of 16. A short entry at the end of a file whose length is
+            ' not a multiple of 16 is not read.
+            For i = 0 To tableBuffer.Length - 16 Step 16
                 ' A 16-byte entry whose first 12 bytes are all FF ends the table.
                 For j = 0 To 11
                     If Not tableBuffer(i + j) = &HFF Then Exit For
@@ -474,7 +473,10 @@ Partial Friend Class ClassFlash
                     mRep.Prog = pv
                     Report()
                 End If
-                If isCancel(gRes.ResUnknow, "ECM000") Then Return False
+                If isCancel(gRes.ResUnknow, "ECM000") Then
+                    fr.Close()
+                    Return False
+                End If
 
                 addLow = CLng(block) * blockSize
                 fr.Seek(addLow, SeekOrigin.Begin)
@@ -523,6 +525,7 @@ Partial Friend Class ClassFlash
             End If
 
         Catch ex As Exception
+            fr.Close()
             mRep.Md = 0
             ReportError(Lang("扫描错误", "Scan error"), Lang("扫描缓冲区错误(ESB0FF)!", "Scan buffer error."))
             Return False
