@@ -143,7 +143,7 @@ Partial Friend Class ClassFlash
                     End If
                 Else
                     'B0h19/09/或90h10/00
-                    Dim ss() As String = Split(UCase(mDev.IdDevNor), "H")
+                    Dim ss() As String = Split(Split(UCase(mDev.IdDevNor), "+")(0), "H")
                     ' Splitting on "H" turns "90H10/00" into "90" and "10/00". That gives address
                     ' 90h, with data 10h when ECC is on or 00h when it is off.
                     ADVAL(0) = CInt("&h" & ss(0))
@@ -152,9 +152,16 @@ Partial Friend Class ClassFlash
                     Else
                         DTVAL(0) = CByte("&h" & Split(ss(1), "/")(1))
                     End If
+                    ' A second register follows a plus sign, as in "B0H19/09+D0H01/00".
+                    If InStr(mDev.IdDevNor, "+") > 0 Then
+                        ss = Split(Split(UCase(mDev.IdDevNor), "+")(1), "H")
+                        ADVAL(1) = CInt("&h" & ss(0))
+                        If eccEnable Then DTVAL(1) = CByte("&h" & Split(ss(1), "/")(0)) Else DTVAL(1) = CByte("&h" & Split(ss(1), "/")(1))
+                    End If
                 End If
 
                 ok = SpiNandUnlock_A0B0(smd, ADVAL(0), DTVAL(0))
+                If ok And ADVAL(1) <> 0 Then ok = SpiNandUnlock_A0B0(smd, ADVAL(1), DTVAL(1))
 
             End If
 
@@ -452,9 +459,10 @@ Partial Friend Class ClassFlash
         ' The output file name is the part of mDev.Device before the first space.
         Dim fb1 As New FileStream(mOpt.BufferPath & "\Buffer" & ADNO.ToString & ".buf", FileMode.Open, FileAccess.Read, FileShare.Read)
         '创建或改写文件
-        Dim fs1 As New FileStream(mOpt.BufferPath & "\" & Split(mDev.Device, " ")(0) & "_1.bin", FileMode.OpenOrCreate, FileAccess.Write)
+        Dim fs1 As FileStream = Nothing
 
         Try
+            fs1 = New FileStream(mOpt.BufferPath & "\" & Split(mDev.Device, " ")(0) & "_1.bin", FileMode.Create, FileAccess.Write)
 
             rp0 = 0
             lastPage = BLOCKSUM - 1
@@ -501,10 +509,10 @@ Partial Friend Class ClassFlash
                 ' Stops at the first byte that breaks an all-00h or all-FFh run. mixData then
                 ' means the bytes are summed one by one.
                 For a = 0 To bg - 1
-                    If BitData(a) = 0 Then
+                    If BitDataM(a) = 0 Then
                         zeroOnly = True
                         If ffOnly Then mixData = True
-                    ElseIf BitData(a) = 255 Then
+                    ElseIf BitDataM(a) = 255 Then
                         ffOnly = True
                         If zeroOnly Then mixData = True
                     Else
@@ -520,7 +528,7 @@ Partial Friend Class ClassFlash
                 If CalcSum Then
                     If mixData Then
                         For a = 0 To bg - 1
-                            n += BitData(a)
+                            n += BitDataM(a)
                         Next
                     ElseIf zeroOnly Then
                         n = 0
