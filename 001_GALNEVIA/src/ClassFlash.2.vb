@@ -53,6 +53,7 @@ Partial Friend Class ClassFlash
                     mParCountArea(area) = 1
                 Else
                     mPar.DataSize(area) = 0
+                    mParCountArea(area) = maxIndex
                     For i As Integer = 0 To maxIndex - 1
                         items = Split(lines(i + 1), ",")
                         ' Rows without exactly five fields are skipped and stay zero, adding
@@ -448,9 +449,8 @@ Partial Friend Class ClassFlash
                 End If
             End If
         Next
-        ' Returns False whenever Md is empty, including a round in which every socket failed while
-        ' still below the limit.
-        If mRep.Md = 0 Then
+        ' Returns False once every started socket is disabled.
+        If (mRep.MdStart And CInt(2 ^ mDev.Md - 1) And Not mRep.MdNc) = 0 Then
             ReportError("", Lang("已经禁用所有适配器，将停止量产烧录", "All adapters have been disabled and will stop mass program."))
             Return False
         Else
