@@ -235,6 +235,7 @@ ok1:
                     End If
                 End If
             Loop
+            mRep.Md = touchok And mRep.Md
             mRep.Oper = "CheckTouch"
             mRep.Ts = ""
             Report()
@@ -482,6 +483,7 @@ again:
                 ' gives 3 erases.
                 For i = 0 To mAppIni.EraseLastCount
                     bOk = EraseNand(False, True)
+                    If Not bOk Then Exit For
                 Next
             End If
         End If
@@ -502,7 +504,7 @@ again:
             bOk = LoadPartTable()
         End If
         If bOk Then
-            AutoRun()
+            bOk = AutoRun()
         End If
         StopProgram(bOk)
     End Sub
