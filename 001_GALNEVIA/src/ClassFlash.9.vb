@@ -156,9 +156,9 @@ next5:
         Dim blockSum As Integer = mDev.SizeNandBlockSum(ce)
 
         If mDev.SizeNandSpare(ce) = 0 Then
-            ' The spare is padded by 64 bytes per page, and the block is rebuilt from the page
-            ' count taken before padding.
-            pageSize += &H40
+            ' The spare is padded by 64 bytes per page below 4096 main bytes and 128 from there
+            ' up, and the block is rebuilt from the page count taken before padding.
+            If mainSize < &H1000 Then pageSize = mainSize + &H40 Else pageSize = mainSize + &H80
             blockSize = pageSize * pageNum
         End If
 
@@ -186,7 +186,10 @@ next6:
 
         ' With no recorded bad block on any active socket, it returns before the timeout or
         ' selection is changed.
-        If bbmd = 0 Then Return True
+        If bbmd = 0 Then
+            If mAppIni.IntEccEnable Then SpiNandUnlock(mRep.Md, True)
+            Return True
+        End If
 
         ReportStart(Lang("正在校验", "Programing"), "正在检测器件坏块" & CalcAdNo(mRep.Md, False) & " ...")
 
@@ -248,6 +251,7 @@ next6:
                         ReportError("编程失败", "编程器件失败(EBB04)")
                         Return False
                     End If
+                    GoTo next7
                 End If
 
                 Dim verifyPass As Boolean = False
