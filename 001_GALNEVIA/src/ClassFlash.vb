@@ -143,9 +143,9 @@ Partial Friend Class ClassFlash
             Return mCancel
         End Get
         Set(ByVal b As Boolean)
-            clsDll.Cancel = True
-            clsSpi.Cancel = True
-            mCancel = True : mBusy = False
+            clsDll.Cancel = b
+            clsSpi.Cancel = b
+            mCancel = b : mBusy = False
         End Set
     End Property
 
