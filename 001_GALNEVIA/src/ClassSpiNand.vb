@@ -140,7 +140,9 @@ Friend Class ClassSpiNand
         clsDll.op(gOperationCode.WriteCommand, &HB0)
         clsDll.op(gOperationCode.WriteCommand, 0)
         clsDll.op(gOperationCode.CEHigh, 1)
+        clsDll.op(gOperationCode.CEHigh, 0)
         clsDll.op(gOperationCode.WriteCommand, &HFF)
+        clsDll.op(gOperationCode.CEHigh, 1)
         Threading.Thread.Sleep(10)
         Return True
     End Function
@@ -607,6 +609,7 @@ Friend Class ClassSpiNand
         Threading.Thread.Sleep(10)
 
         'C. Check status to make sure the transfer is complete
+        tickcount = My.Computer.Clock.TickCount
         Do
             clsDll.op(gOperationCode.CEHigh, 0)
             clsDll.op(gOperationCode.WriteCommand, &HF)
@@ -708,7 +711,8 @@ Friend Class ClassSpiNand
         clsDll.op(gOperationCode.CEHigh, 1)
         Threading.Thread.Sleep(1)
 
-        ' This poll checks its limit against the same tickcount taken before the Set Feature loop.
+        ' This poll restarts tickcount before checking its limit.
+        tickcount = My.Computer.Clock.TickCount
         Do
             clsDll.op(gOperationCode.CEHigh, 0)
             clsDll.op(gOperationCode.WriteCommand, &HF)
@@ -844,7 +848,7 @@ Friend Class ClassSpiNand
         Dim iRes As gRes
         Dim ret As Integer = 0
         Dim n As Integer = length - 1
-        ReDim buf(0 To n)
+        ReDim Preserve buf(0 To n)
         ' WriteNand is given an 8-entry address array with every entry set to addr.
         Dim test(7) As Long
         For i As Integer = 0 To 7
