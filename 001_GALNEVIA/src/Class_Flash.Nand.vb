@@ -257,6 +257,11 @@ Partial Class ClassFlash
                 AddSB += 1
                 If AddSB = sizeBlockSum Then Exit Do
 
+                For x2 = 0 To mDev.Md - 1
+                    AddSize(x2) = AddSB
+                    AddBase(x2) = AddSB * sizeBlock
+                Next
+
             Loop
 
             For x2 = 0 To mDev.Md - 1
@@ -286,8 +291,9 @@ Partial Class ClassFlash
             Return True
 
         Catch ex As Exception
-            ' No error text is reported here. Callers see only False with every socket cleared.
+            ' Reports the exception, then returns False with every socket cleared.
             mRep.Md = 0
+            ReportError(Lang("查空失败", "Blank-check Failed"), Lang("查空失败", "Blank-check fails") & vbCrLf & ex.ToString)
             Return False
         End Try
 
