@@ -41,7 +41,7 @@ Partial Public Class FormSetting
                 Else
                     If mDev.SizeNor.Length = 1 Then 'Nor??
                         gAreaName = New String() {" USER", " REG1", " REG2", " REG3", " REG4", " EXT1", " EXT2", " EXT3", " PART"}
-                    ElseIf mDev.SizeNand.Length = 2 Then 'GetSpare??sTypes????????NandCE.ChipSum>1 and NorCE.ChipSum>1?
+                    ElseIf mDev.SizeNor.Length = 2 Then 'GetSpare??sTypes????????NandCE.ChipSum>1 and NorCE.ChipSum>1?
                         gAreaName = New String() {" CE0", " CE1", " REG1", " REG2", " REG3", " REG4", " EXT1", " EXT2", " PART"}
                     Else '??NorCE>=3?NorrCE.ChipSum>=2 and NandCE.ChipSum=0?
                         gAreaName = New String() {" CE0", " CE1", " CE2", " CE3", " REG1", " REG2", " EXT1", " EXT2", " PART"}
