@@ -34,7 +34,6 @@ Partial Public Class FormSetting
             mAppIni.Program = CheckBoxProgram.Checked
             mAppIni.ProgramVerify = CheckBoxProgramVerify.Checked
             mAppIni.Verify = CheckBoxVerify.Checked
-            mAppIni.EraseLast = CheckBoxEraseLast.Checked
             ' The erase-last count is saved only when the application name contains "eraselast",
             ' compared case-insensitively.
             If InStr(LCase(gcAppName), "eraselast") > 0 Then
@@ -91,19 +90,19 @@ Partial Public Class FormSetting
             mAppIni.WriteBlankPage = CheckBoxWriteBlankPage.Checked
         End If
 
-        ' These texts are parsed with CInt, so an empty or non-numeric entry throws here.
-        mAppIni.UserBlockStart = CInt(ComboUserBlockStart.Text)
-        mAppIni.UserBlockEnd = CInt(ComboUserBlockEnd.Text)
-        mAppIni.GoodBlockStart(0) = CInt(ComboGoodBlockStart.Text)
-        mAppIni.GoodBlockEnd(0) = CInt(ComboGoodBlockEnd.Text)
+        ' These texts are parsed with Val, so an empty entry gives 0 here and CheckAppIni reports it.
+        mAppIni.UserBlockStart = Val(ComboUserBlockStart.Text)
+        mAppIni.UserBlockEnd = Val(ComboUserBlockEnd.Text)
+        mAppIni.GoodBlockStart(0) = Val(ComboGoodBlockStart.Text)
+        mAppIni.GoodBlockEnd(0) = Val(ComboGoodBlockEnd.Text)
         ' -1 is the stored marker for "Each byte" and for "Non-FF". Any other text must parse as a
         ' number.
         If ComboBadBlockMarkAddr.Text = "Each byte" Then mAppIni.BadBlockMarkAddr = -1 Else mAppIni.BadBlockMarkAddr = CInt(ComboBadBlockMarkAddr.Text)
-        If ComboBadBlockMarkValue.Text = "Non-FF" Then mAppIni.BadBlockMarkValue = -1 Else mAppIni.BadBlockMarkValue = CInt(ComboBadBlockMarkValue.Text)
+        If ComboBadBlockMarkValue.Text = "Non-FF" Then mAppIni.BadBlockMarkValue = -1 Else mAppIni.BadBlockMarkValue = Convert.ToInt32(ComboBadBlockMarkValue.Text, 16)
         mAppIni.BadBlockMaxCound = CInt(ComboBadBlockMaxCound.Text)
         mAppIni.BadBlockMaxByPart = CheckBoxBadBlockMaxByPart.Checked
-        mAppIni.SwBit = CInt(TextBoxSwBit.Text)
-        mAppIni.SwByte = CInt(TextBoxSwByte.Text)
+        mAppIni.SwBit = Val(TextBoxSwBit.Text)
+        mAppIni.SwByte = Val(TextBoxSwByte.Text)
         mAppIni.IntEccEnable = CheckBoxIntEccEnable.Checked
         mAppIni.IntEccMode = ComboBoxIntEccMode.SelectedIndex
 
@@ -166,7 +165,7 @@ Partial Public Class FormSetting
             If CheckBoxStopByGoodBlocks.Checked Then
                 ' The good-block region must start at block 0 and end within the device. Example:
                 ' 1024 blocks allows an end of at most 1023.
-                If CInt(ComboGoodBlockStart.Text) > 0 Or CInt(ComboGoodBlockEnd.Text) > CInt(mDev.SizeNandBlockSum(0) - 1) Then
+                If Not IsNumeric(ComboGoodBlockStart.Text) OrElse Not IsNumeric(ComboGoodBlockEnd.Text) OrElse (CInt(ComboGoodBlockStart.Text) > 0 Or CInt(ComboGoodBlockEnd.Text) > CInt(mDev.SizeNandBlockSum(0) - 1)) Then
                     tStr = "设置错误在【" & LabelGoodBlocks.Text & "】！" & vbCrLf & "请重新输入有效值与核对确认..."
                 End If
             End If
@@ -189,7 +188,7 @@ Partial Public Class FormSetting
         End If
         If tStr = "" And mOnceSave Then
             ' The user-block end must be a valid block index, from 0 to block count minus 1.
-            If CInt(ComboUserBlockEnd.Text) > CInt(mDev.SizeNandBlockSum(0) - 1) Then
+            If Not IsNumeric(ComboUserBlockEnd.Text) OrElse CInt(ComboUserBlockEnd.Text) > CInt(mDev.SizeNandBlockSum(0) - 1) Then
                 tStr = "选择【" & LabelUserBlock.Text & " 末块序号 = " & ComboUserBlockEnd.Text & "】，已经超出器件选型的块数目！" & vbCrLf & "请重新选择有效块序号: 1 - " & CStr(CInt(mDev.SizeNandBlockSum(0) - 1))
             End If
         End If
@@ -262,7 +261,7 @@ Partial Public Class FormSetting
                 ' The swap bit and byte are compared with the values GetInitSwbit derives from the
                 ' device geometry. No warning is raised when it returns False.
                 If GetInitSwbit(mDev.SizeNand(0), mDev.SizeNandPage(0), mDev.SizeNandBlockSum(0), mDev.BlockFormat, tSwBit, tSwByte, tSwShift) Then
-                    If CInt(TextBoxSwBit.Text) <> tSwBit Or CInt(TextBoxSwByte.Text) <> tSwByte Then
+                    If Val(TextBoxSwBit.Text) <> tSwBit Or Val(TextBoxSwByte.Text) <> tSwByte Then
                         tStr = tStr & "输入【" & LabelSw.Text & " = " & TextBoxSwBit.Text & "/" & TextBoxSwByte.Text & "】，与芯片规格书默认值可能不匹配！" & vbCrLf
                         tOkVisible = True ' Ok Reprogram
                     End If
@@ -339,7 +338,7 @@ Partial Public Class FormSetting
     End Sub
     ''' <summary>
     ''' The block-range and mark combos share one key filter, because their text is later parsed
-    ''' with CInt.
+    ''' as a number.
     ''' </summary>
     Private Sub ComboBox_KeyPress(sender As Object, e As KeyPressEventArgs) Handles ComboBadBlockMarkValue.KeyPress, ComboBadBlockMarkAddr.KeyPress, ComboGoodBlockEnd.KeyPress, ComboGoodBlockStart.KeyPress, ComboUserBlockEnd.KeyPress, ComboUserBlockStart.KeyPress
         e.KeyChar = GetKeyCharNumeral(e.KeyChar)
