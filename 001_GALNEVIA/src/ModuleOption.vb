@@ -295,6 +295,7 @@ Module ModuleOption
             [structure] = Split(foundFile, "\")
             If UCase(IO.Path.GetFileName(foundFile)) = "BUFFER0.PAR" Then
                 Dim tmp As String() = IO.File.ReadAllLines(foundFile)
+                If tmp.Length = 0 Then Continue For
                 buffer_cid = Split(tmp(0), ",")
                 If buffer_cid.Length = 5 Then
                     If buffer_cid(2) = "ScanMaster" Then
@@ -458,7 +459,7 @@ Module ModuleOption
             Tmp = CLng((U_CRC And &HFFFFFF00) / 256) And &HFFFFFF
             U_CRC = Tmp Xor crcTbl(CRC_ByteValue) '查表运算
         Next
-        CRC_Value = U_CRC Xor &HFFFFFFFF   '最后按位取非运算
+        CRC_Value = U_CRC Xor &HFFFFFFFFL   '最后按位取非运算
         Return CRC_Value
     End Function
 
@@ -470,7 +471,7 @@ Module ModuleOption
     ''' <param name="Precondition">0000 0000 or FFFF FFFF</param>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Friend Function InitCrc32(ByRef crc32Table() As Long, Optional Seed As Long = &HEDB88320, Optional Precondition As Long = &HFFFFFFFF) As Long
+    Friend Function InitCrc32(ByRef crc32Table() As Long, Optional Seed As Long = &HEDB88320L, Optional Precondition As Long = &HFFFFFFFFL) As Long
         '  Seed As Long = &HEDB88320 &HEDB88320 = 1110 1101 1011 1000 1000 0011 0010 0000
         ' &HFFFFFFFF = 1111 1111 1111 1111 1111 1111 1111 1111
         Dim I As Integer         '外层for循环控制变量  
@@ -673,7 +674,7 @@ Module ModuleOption
         Dim retText As String() = New String(2) {}
         Dim strTemp As String
         strTemp = gcAppName & " (V3.2.08.24)" & vbCrLf
-        strTemp = strTemp & Lang({"算法版本更新信息: ", "Revision History: "}, language) & vbCrLf
+        strTemp = strTemp & Lang("算法版本更新信息: ", "Revision History: ", language) & vbCrLf
         retText(0) = strTemp
 
         '-----------------------------------------------------------
@@ -683,13 +684,13 @@ Module ModuleOption
         Dim rev As String = ""
         Dim [rem] As String = ""
         ' The language picks the ".rev" or ".rev.eng" file.
-        Dim fn As String = gcBasePath & "\App\" & gcAppName & Lang({".rev", ".rev.eng"}, language)
+        Dim fn As String = gcBasePath & "\App\" & gcAppName & Lang(".rev", ".rev.eng", language)
         Dim n As Integer = 0
         If GetAppInfoByRevFile(fn, As1, rev, [rem], n) Then
             Dim revOffset As Integer
             ' A file that starts with "[AppInfo]" and has more than five lines has its first five
             ' lines skipped. Otherwise every line is shown.
-            If As1(0) = "[AppInfo]" And As1.Length > 5 Then revOffset = 5
+            If As1.Length > 5 AndAlso As1(0) = "[AppInfo]" Then revOffset = 5
             '-----------------------------------------------------------
             For i As Integer = revOffset To As1.Length - 1
                 strTemp = strTemp & As1(i) & vbCrLf

@@ -361,10 +361,9 @@ Module ModuleOption
             CrcValue = idxTemp Xor CrcTable(vtmp)
         Next
         '最后，将计算结果同CrcValue异或
-        Dim CrcFinal As Long = CrcValue Xor -1
-        ' The result is the standard reflected CRC-32, sign-extended: "123456789" gives
-        ' &HCBF43926, which is returned as a negative Long, so only the low 32 bits should be
-        ' shown. An empty array gives 0.
+        Dim CrcFinal As Long = (CrcValue Xor -1) And &HFFFFFFFFL
+        ' The result is the standard reflected CRC-32 as an unsigned value: "123456789" gives
+        ' &HCBF43926. An empty array gives 0.
         CalcCrc32 = CrcFinal
 
     End Function
