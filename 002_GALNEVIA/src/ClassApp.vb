@@ -84,6 +84,7 @@ Partial Friend Class ClassFlash
                 End If
 
                 totalSum = 0
+                count = 0
                 Dim msg As String
                 For block = blockStart To blockEnd
                     ' For example, block 512 of 1024 gives 50. lastProg starts at 0 and carries
@@ -357,7 +358,7 @@ Public Class ClassApp
     End Property
     Public WriteOnly Property StopByAuto As Boolean
         Set(ByVal value As Boolean)
-            clsFlash.StopByAuto = True
+            clsFlash.StopByAuto = value
         End Set
     End Property
     Public ReadOnly Property GetStopByAuto As Boolean
