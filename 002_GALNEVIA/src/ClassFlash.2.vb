@@ -392,7 +392,7 @@ Partial Class ClassFlash
                 End If
             End If
         Next
-        If mRep.Md = 0 Then
+        If (mRep.MdStart And CInt(2 ^ mDev.Md - 1) And Not mRep.MdNc) = 0 Then
             ReportError("", Lang("已经禁用所有适配器，将停止量产烧录", "All adapters have been disabled and will stop mass program."))
             Return False
         End If
