@@ -216,11 +216,12 @@ Partial Class ClassFlash
                 Else
                     If mRep.MassMode And mOpt.StartByWait Then '量产-忽略接触不良
                         ' This branch means at least one wanted socket is touched. After
-                        ' StartByWaitTimes seconds it exits with only those sockets, and Md is not
-                        ' narrowed here.
+                        ' StartByWaitTimes seconds it exits with only those sockets, and Md is
+                        ' narrowed to them here.
                         If touchok And mdAll Then
                             If My.Computer.Clock.TickCount - t0 > mOpt.StartByWaitTimes * 1000 Then
                                 Call ReportAlarm("量产模式自动忽略接触不良(" & Hex(touchok) & ")，已等待超时" & mOpt.StartByWaitTimes.ToString & "秒", False)
+                                mRep.Md = (touchok And mRep.Md)
                                 Exit Do
                             End If
                         Else
@@ -652,9 +653,9 @@ Partial Class ClassFlash
             If isOk And mAppIni.VerifyOnce Then
                 If isOk Then isOk = CheckTouchLast(True)
                 If isOk Then Call clsDll.dlOne(0)
-                If mAppIni.SkipBadBlockMode = 2 Then
+                If isOk And mAppIni.SkipBadBlockMode = 2 Then
                     isOk = VerifyNandAllBlocks(mAppIni.StopBySwapBits)
-                Else
+                ElseIf isOk Then
                     isOk = VerifyNandAfterRead()
                 End If
             End If
@@ -737,6 +738,7 @@ Partial Class ClassFlash
         End If
         'Blank
         If isOk And mAppIni.EraseBlankOnce Then
+            isOk = SpiNandUnlock(mRep.Md, mAppIni.IntEccEnable)
             isOk = BlankNand()
         End If
         Call StopProgram(isOk)
