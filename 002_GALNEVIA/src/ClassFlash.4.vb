@@ -37,7 +37,7 @@ Partial Friend Class ClassFlash
             If mRes And mAppIni.VerifyOnce Then
                 ' Verify applies the configured unlock again after writing.
                 If mRes Then mRes = SpiNandUnlock(mRep.Md, mAppIni.IntEccEnable)
-                mRes = VerifyNand(mAppIni.AccessUserBlocks)
+                If mRes Then mRes = VerifyNand(mAppIni.AccessUserBlocks)
             End If
         End If
         'End
@@ -248,6 +248,7 @@ Partial Friend Class ClassFlash
                     Else
                         mOperSave = mRep.Oper
                         mRep.Oper = "Running" : mRep.Info = "        适配器#" & (m + 1).ToString & ": 器件ID正确, MID=" & mIdmT & "h, DID=" & mIdvT & "h." : mRep.ProgText = "ID正确" : mRep.Res(m) = 1 : mRep.Color = UP2013Module.ModuleDLL.gColor.Green : Report()
+                        mRep.Oper = mOperSave
                     End If
                 End If
                 ' mRet also holds the NandReadId result, so a failed read reaches this call as
