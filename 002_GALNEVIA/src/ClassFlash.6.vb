@@ -90,6 +90,7 @@ Partial Friend Class ClassFlash
                     ReportAlarm("访问用户数据区域: Block " & blockStart.ToString & " - " & BlockEnd.ToString & ".", False)
                 End If
                 sumValue = 0
+                adc = 0
 
                 For blockCount = blockStart To BlockEnd
                     ' Progress is reported only when the whole percent changes.
@@ -464,7 +465,7 @@ Partial Friend Class ClassFlash
             ' Each 16-byte record holds a little-endian Int32 start block, end block and Stype;
             ' bytes 12-15 are not read. A record whose first 12 bytes are all FFh, or whose 16
             ' bytes are all 00h, ends the table.
-            For i = 0 To buf.Length - 1 Step 16
+            For i = 0 To buf.Length - 16 Step 16
                 For lf = 0 To 11
                     If buf(i + lf) <> 255 Then Exit For
                 Next
