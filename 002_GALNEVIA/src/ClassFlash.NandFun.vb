@@ -333,9 +333,14 @@ Partial Class ClassFlash
                 '如果是严格按照X[,B0H[scdix]/[eccsize][01]][,90H[devcode1][devcode2]][,B0H[xx]...[dd]]格式的
                 Dim mdev_spec As String() = Split(UCase(mDev.IdDevNor), "H")
                 sf(0) = CInt("&h" & mdev_spec(0))
-                If eccEnable Then val(0) = CByte("&h" & Split(mdev_spec(1), "/")(0)) Else val(0) = CByte("&h" & Split(mdev_spec(1), "/")(1))
+                If eccEnable Then val(0) = CByte("&h" & Split(Split(mdev_spec(1), "+")(0), "/")(0)) Else val(0) = CByte("&h" & Split(Split(mdev_spec(1), "+")(0), "/")(1))
+                If mdev_spec.Length > 2 Then
+                    sf(1) = CInt("&h" & Split(mdev_spec(1), "+")(1))
+                    If eccEnable Then val(1) = CByte("&h" & Split(mdev_spec(2), "/")(0)) Else val(1) = CByte("&h" & Split(mdev_spec(2), "/")(1))
+                End If
             End If
             bUnlocked = SpiNandUnlock_A0B0(smd, sf(0), val(0))
+            If bUnlocked And sf(1) <> 0 Then bUnlocked = SpiNandUnlock_A0B0(smd, sf(1), val(1))
             ReportAlarmSdk(Hex(smd) & " SpiNandUnlock: 0xA0=00, 0x" & Hex(sf(0)) & "=" & Hex00(val(0)) & " (P[15NOR器件ID]=" & mDev.IdDevNor & ")")
         End If
         Return bUnlocked
@@ -730,7 +735,7 @@ Partial Class ClassFlash
             resultStr(index) = HexCheckSum(index, sumLong)
             q = ""
             If dbt_Amount > 0 Then
-                q &= "数据块共" & dbt_Amount.ToString() & "块(容量≈" & Format(sum \ (1024 * 1024), "0.00") & "MB), "
+                q &= "数据块共" & dbt_Amount.ToString() & "块(容量≈" & Format(sum / (1024 * 1024), "0.00") & "MB), "
             End If
             If ubt_Ff_Amount > 0 Then
                 q &= "无效块共" & ubt_Ff_Amount.ToString() & "块(全00h表示坏块!), "
@@ -761,6 +766,7 @@ Partial Class ClassFlash
         ' A disabled adapter returns before the buffer is touched.
         If (mRep.Md And mOpt.MdNc(mRep.AppId)) > 0 Then
             ReportAlarm("适配器#" + (md + 1).ToString + " 已禁用, 不能读取", False)
+            StopProgram(False)
             Return
         End If
         ok = True
