@@ -58,7 +58,8 @@ Partial Class ClassFlash
         ' Example: 20 * 131072 \ 20000 + 3000 = 3131.
         Dim tout As Integer = mOpt.PulseNand * mDev.SizeNandBlock(0) \ 20000 + 3000  '计算超时 20us/Byte   + 3.0s
         Dim res As gRes = clsDll.SetTimeout(mOpt.PulseNand, mOpt.TimeOutNand, tout)
-        res = clsDll.SetMd(mRep.Md)  'Check PowerOn   If fails again exit---        
+        If res = gRes.ResOk Then res = clsDll.SetMd(mRep.Md) 'Check PowerOn   If fails again exit---        
+        If res <> gRes.ResOk Then ReportError("编程失败", "编程器件失败") : Return False
         clsDll.op(20, 1)         'Set Buffer channel 0 ....
 
         Dim aEfh(64 - 1) As Byte                    'Sts,ID data
@@ -173,7 +174,8 @@ Partial Class ClassFlash
 
         Dim tout As Integer = mOpt.PulseNand * mDev.SizeNandBlock(0) \ 20000 + 3000  '计算超时 20us/Byte   + 3.0s
         Dim res As gRes = clsDll.SetTimeout(mOpt.PulseNand, mOpt.TimeOutNand, tout)
-        res = clsDll.SetMd(mRep.Md)
+        If res = gRes.ResOk Then res = clsDll.SetMd(mRep.Md)
+        If res <> gRes.ResOk Then ReportError("校验失败", "校验器件失败") : Return False
 
         Dim mProg As Integer, mIDN As Integer, mdAct As Integer, cIDN As Integer
         Dim mDeviceBw As Integer, mSizeMain As Integer, mSizeSpare As Integer, mSizePage As Integer, mPageOfBlock As Integer
@@ -264,6 +266,7 @@ Partial Class ClassFlash
                                     cb = 2 ^ mIDN
                                     If (mdAct And cb) = 0 Then Continue For
                                     bn = mBlockNo(mIDN)
+                                    If bn >= mMaxBlock Then mdAct = mdAct And (&HFF - cb) : Continue For
                                     If mBBT(mIDN * mMaxBlock + bn) > 0 Then
                                         mdAct = mdAct And (&HFF - cb)
                                         mBadCount(mIDN) += 1
@@ -384,6 +387,7 @@ Partial Class ClassFlash
                             If mBlockCount = pBlocks Then Exit Do
                             bufBlock += 1
                             For mIDN = 0 To mDev.Md - 1
+                                cb = 2 ^ mIDN
                                 If (mRep.Md And CInt(2 ^ mIDN)) = 0 Then Continue For
                                 mBlockNo(mIDN) += 1
                                 ' Running past the last chip block aborts everything in mode 1.
