@@ -338,6 +338,9 @@ Partial Public Class FormSetting
             CheckBoxCheckBadBlock.Checked = True
             CheckBoxBlank.Checked = True
             RadioButtonBlankStop.Checked = True
+            ComboBoxBlankBlocks.Enabled = CheckBoxBlank.Checked
+            RadioButtonBlankStop.Enabled = CheckBoxBlank.Checked
+            RadioButtonBlankErase.Enabled = CheckBoxBlank.Checked
             CheckBoxErase.Checked = False
 
             CheckBoxProgram.Checked = True
@@ -363,6 +366,9 @@ Partial Public Class FormSetting
             CheckBoxCheckId.Checked = True
             CheckBoxCheckBadBlock.Checked = True
             CheckBoxBlank.Checked = False
+            ComboBoxBlankBlocks.Enabled = CheckBoxBlank.Checked
+            RadioButtonBlankStop.Enabled = CheckBoxBlank.Checked
+            RadioButtonBlankErase.Enabled = CheckBoxBlank.Checked
             CheckBoxErase.Checked = False
 
             CheckBoxProgram.Checked = False
