@@ -352,7 +352,6 @@ Partial Public Class FormSetting
             mAppIni.Program = CheckBoxProgram.Checked
             mAppIni.ProgramVerify = CheckBoxProgramVerify.Checked
             mAppIni.Verify = CheckBoxVerify.Checked
-            mAppIni.EraseLast = CheckBoxEraseLast.Checked
             If InStr(LCase(gcAppName), "eraselast") > 0 Then
                 mAppIni.EraseLast = CheckBoxEraseLast.Checked
             End If
@@ -416,7 +415,7 @@ Partial Public Class FormSetting
         If ComboBadBlockMarkValue.Text = "Non-FF" Then
             mAppIni.BadBlockMarkValue = -1
         Else
-            mAppIni.BadBlockMarkValue = CInt(ComboBadBlockMarkValue.Text)
+            mAppIni.BadBlockMarkValue = Convert.ToInt32(ComboBadBlockMarkValue.Text, 16)
         End If
         mAppIni.BadBlockMaxCound = CInt(ComboBadBlockMaxCound.Text)
         mAppIni.BadBlockMaxByPart = CheckBoxBadBlockMaxByPart.Checked
