@@ -197,6 +197,7 @@ Module ModuleApp
             a.EraseCheckBadBlock = CBool(GetS("EraseCheckBadBlock", s)) : If init = True Then a.EraseCheckBadBlock = True
             a.EraseCheckBadBlockByOne = CBool(GetS("EraseCheckBadBlockByOne", s)) '单颗自检
             a.EraseBlank = CBool(GetS("EraseBlank", s))
+            a.EraseBlankBlocks = CInt(GetS("EraseBlankBlocks", s))
             a.Program = CBool(GetS("Program", s)) : If init = True Then a.Program = True
             a.ProgramVerify = CBool(GetS("ProgramVerify", s)) : If init = True Then a.ProgramVerify = True
             a.Verify = CBool(GetS("Verify", s)) : If init = True Then a.Verify = True
@@ -392,7 +393,7 @@ Module ModuleApp
             Return True
         Catch ex As Exception
             MsgBox(ex.ToString)
-            Return True
+            Return False
         End Try
     End Function
 
