@@ -270,6 +270,7 @@ Module ModuleOption
             ep = Split(en, "\")
             If UCase(IO.Path.GetFileName(en)) = "BUFFER0.PAR" Then
                 Dim buf As String() = IO.File.ReadAllLines(en)
+                If buf.Length = 0 Then Continue For
                 Dim bar As String() = Split(buf(0), ",")
                 If bar.Length <> 5 Then Continue For
                 If bar(2) <> "ScanMaster" Then Continue For
@@ -606,20 +607,20 @@ Module ModuleOption
     Friend Function GetAppAboutSub(Optional ByVal language As String = "Chinese") As String()
         Dim str As String() = New String(2) {}
         Dim s As String = ModuleApp.gcAppName & " " & "(V3.2.11.10)" + vbCrLf
-        s &= Lang({"算法版本更新信息: ", "Revision History: "}, language) & vbCrLf
+        s &= Lang("算法版本更新信息: ", "Revision History: ", language) & vbCrLf
         str(0) = s
         '
         s = ""
         Dim appInfo As String() = New String(0) {""}
         Dim ReleaseInfo As String = ""
         Dim ReleaseCode As String = ""
-        Dim appRevFile As String = gcBasePath & "\App\" & gcAppName & Lang({".rev", ".rev.eng"}, language)
+        Dim appRevFile As String = gcBasePath & "\App\" & gcAppName & Lang(".rev", ".rev.eng", language)
         Dim n As Integer = 0
         If GetAppInfoByRevFile(appRevFile, appInfo, ReleaseInfo, ReleaseCode, n) = True Then
             Dim ii As Integer
             ' When the file starts with "[AppInfo]" and has more than 5 lines, its first 5 lines
             ' are skipped; otherwise every line is shown.
-            If appInfo(0) = "[AppInfo]" And appInfo.Length > 5 Then
+            If appInfo.Length > 5 AndAlso appInfo(0) = "[AppInfo]" Then
                 ii = 5
             End If
             For ii = ii To appInfo.Length - 1
