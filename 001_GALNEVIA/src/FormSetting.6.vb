@@ -236,7 +236,7 @@ Partial Public Class FormSetting
         If CheckBoxEraseAll.Checked Then
             CheckBoxEraseCheckBadBlock.Enabled = True
             CheckBoxEraseBlank.Enabled = True
-            CheckBoxEraseCheckBadBlockByOne.Enabled = True
+            CheckBoxEraseCheckBadBlockByOne.Enabled = CheckBoxEraseCheckBadBlock.Checked
         Else
             CheckBoxEraseCheckBadBlock.Enabled = False
             CheckBoxEraseBlank.Enabled = False
