@@ -559,7 +559,7 @@ a1:
                 a.SwBit = 0 : a.IntEccEnable = True
             End If
             Return True
-        Catch er As Exception : MsgBox(er.ToString) : Return True
+        Catch er As Exception : MsgBox(er.ToString) : Return False
         End Try
     End Function
 
