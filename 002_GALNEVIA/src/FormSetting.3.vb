@@ -203,6 +203,9 @@ Partial Public Class FormSetting
             CheckBoxCheckId.Checked = True
             CheckBoxCheckBadBlock.Checked = True
             CheckBoxBlank.Checked = False
+            ComboBoxBlankBlocks.Enabled = CheckBoxBlank.Checked
+            RadioButtonBlankStop.Enabled = CheckBoxBlank.Checked
+            RadioButtonBlankErase.Enabled = CheckBoxBlank.Checked
             CheckBoxErase.Checked = True
             CheckBoxEraseCheckBadBlock.Checked = True
             CheckBoxEraseBlank.Checked = False
