@@ -108,9 +108,8 @@ Partial Friend Class ClassFlash
             Return mCancel
         End Get
         Set(ByVal value As Boolean)
-            ' Any assigned value cancels. False cannot clear a cancel.
-            clsDll.Cancel = True
-            mCancel = True
+            clsDll.Cancel = value
+            mCancel = value
             mBusy = False
         End Set
     End Property
@@ -523,6 +522,7 @@ Partial Friend Class ClassFlash
                     mParCountArea(ar) = 1
                 Else '计算BufferX.par
                     mPar.DataSize(ar) = 0
+                    mParCountArea(ar) = max
                     For i As Integer = 0 To max - 1
                         d = Split(buf(i + 1), ",")
                         ' A partition line has five hex fields: file address, card address, chip
