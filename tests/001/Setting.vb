@@ -2,9 +2,13 @@ Public Class SettingTests
     <Fact>
     Public Sub OkWritesAChangedValueToTheIniFile()
         Dim d As New Dialog("AutoProgram")
-        d.Run(Sub(x) x.Find(Of ComboBox)("ComboBadBlockMaxCound").Text = "5", Sub(x) x.Click("ButtonOk"))
+        d.Run(Sub(x) x.Find(Of ComboBox)("ComboBadBlockMaxCound").Text = "5",
+              Sub(x) x.Find(Of ComboBox)("ComboBadBlockMarkValue").Text = "10",
+              Sub(x) x.Click("ButtonOk"))
         Assert.True(d.Ok)
         Assert.Contains("BadBlockMaxCound=5", File.ReadAllLines(d.IniFile))
+        ' The mark value is shown and typed in hex.
+        Assert.Contains("BadBlockMarkValue=16", File.ReadAllLines(d.IniFile))
     End Sub
 
     <Fact>
@@ -20,6 +24,20 @@ Public Class SettingTests
         Assert.False(d.Ok)
         Assert.Contains(d.Boxes, Function(b) b.Contains("设置错误在"))
         Assert.Equal(before, If(File.Exists(d.IniFile), File.ReadAllText(d.IniFile), ""))
+    End Sub
+
+    <Fact>
+    Public Sub AnEmptyBlockFieldIsRefusedWithTheSettingError()
+        Dim d As New Dialog("AutoProgram")
+        Dim stillOpen As Boolean
+        d.Answer = DialogResult.Cancel
+        d.Run(Sub(x) x.Find(Of CheckBox)("CheckBoxStopByGoodBlocks").Checked = True,
+              Sub(x) x.Find(Of ComboBox)("ComboGoodBlockEnd").Text = "",
+              Sub(x) x.Click("ButtonOk"),
+              Sub(x) stillOpen = x.Form.Visible)
+        Assert.True(stillOpen)
+        Assert.False(d.Ok)
+        Assert.Contains(d.Boxes, Function(b) b.Contains("设置错误在"))
     End Sub
 
     <Fact>

@@ -2,9 +2,13 @@ Public Class SettingTests
     <Fact>
     Public Sub OkWritesAChangedValueToTheIniFile()
         Dim d As New Dialog("AutoProgram")
-        d.Run(Sub(x) x.Find(Of ComboBox)("ComboBadBlockMaxCound").Text = "5", Sub(x) x.Click("ButtonOk"))
+        d.Run(Sub(x) x.Find(Of ComboBox)("ComboBadBlockMaxCound").Text = "5",
+              Sub(x) x.Find(Of ComboBox)("ComboBadBlockMarkValue").Text = "10",
+              Sub(x) x.Click("ButtonOk"))
         Assert.True(d.Ok)
         Assert.Contains("BadBlockMaxCound=5", File.ReadAllLines(d.IniFile))
+        ' The mark value is shown and typed in hex.
+        Assert.Contains("BadBlockMarkValue=16", File.ReadAllLines(d.IniFile))
     End Sub
 
     <Fact>
