@@ -14,7 +14,7 @@ Partial Class ClassFlash
         Dim i As Integer, j As Integer, md As Integer
         Dim timeout As Integer = 10000
         Dim rs As ModuleDLL.gRes = clsDll.SetTimeout(mOpt.PulseNor, mOpt.TimeOutNor, timeout)
-        clsDll.op(&H23, mRep.Md)
+        clsDll.op(gOperationCode.SetMd, mRep.Md)
         clsSpi.Unlock_ECCB011(mRep.Md, mAppIni.IntEccEnable)
 
         Dim pageSizeDefault As Integer = &H840
@@ -140,7 +140,7 @@ Partial Class ClassFlash
         Dim i As Integer, j As Integer, md As Integer
         Dim timeout As Integer = 10000
         Dim rs As ModuleDLL.gRes = clsDll.SetTimeout(mOpt.PulseNor, mOpt.TimeOutNor, timeout)
-        clsDll.op(&H23, mRep.Md)
+        clsDll.op(gOperationCode.SetMd, mRep.Md)
         clsSpi.Unlock_ECCB011(mRep.Md, mAppIni.IntEccEnable)
 
         Dim pageSizeDefault As Integer = &H840
@@ -198,7 +198,7 @@ Partial Class ClassFlash
         Dim plane As Integer = 0, pageSize As Integer = mDev.BwNor(plane), rdCount As Integer
         Dim timeout As Integer = 10000
         Dim rs As ModuleDLL.gRes = clsDll.SetTimeout(mOpt.PulseNor, mOpt.TimeOutNor, timeout)
-        clsDll.op(&H23, mRep.Md)
+        clsDll.op(gOperationCode.SetMd, mRep.Md)
 
         ' The read buffer covers four pages: &H840 * 4 = &H2100 (8448) bytes, or &H880 * 4 =
         ' &H2200 (8704) bytes for XT26G01C.
@@ -288,7 +288,7 @@ Partial Class ClassFlash
         Dim i As Integer, j As Integer, md As Integer
         Dim timeout As Integer = 10000
         Dim rs As ModuleDLL.gRes = clsDll.SetTimeout(mOpt.PulseNor, mOpt.TimeOutNor, timeout)
-        clsDll.op(&H23, mRep.Md)
+        clsDll.op(gOperationCode.SetMd, mRep.Md)
 
         Dim sha256(mDev.Md - 1) As String
 

@@ -259,18 +259,18 @@ Partial Friend Class ClassFlash
         ' adno is the CE bit index: adno 0 selects 1, adno 2 selects 4.
         Dim mode As Integer = Math.Pow(2, adno)
         clsDll.op(20, 1)
-        clsDll.op(35, mode) 'Set CE Number
-        clsDll.op(23, 255)
+        clsDll.op(gOperationCode.SetMd, mode) 'Set CE Number
+        clsDll.op(gOperationCode.WriteCommand, 255)
         Threading.Thread.Sleep(10)
-        clsDll.op(23, &H90)
-        clsDll.op(24, &H0)
+        clsDll.op(gOperationCode.WriteCommand, &H90)
+        clsDll.op(gOperationCode.WriteAddress, &H0)
         ' The first byte read becomes idm. The next four are appended to idv, two hex digits each.
-        idm = Hex00(clsDll.Ip(22) And &HFF)
-        idv = Hex00(clsDll.Ip(22) And &HFF)
-        idv = idv & Hex00(clsDll.Ip(22) And &HFF)
-        idv = idv & Hex00(clsDll.Ip(22) And &HFF)
-        idv = idv & Hex00(clsDll.Ip(22) And &HFF)
-        clsDll.op(23, 255)
+        idm = Hex00(clsDll.Ip(gOperationCode.ReadData) And &HFF)
+        idv = Hex00(clsDll.Ip(gOperationCode.ReadData) And &HFF)
+        idv = idv & Hex00(clsDll.Ip(gOperationCode.ReadData) And &HFF)
+        idv = idv & Hex00(clsDll.Ip(gOperationCode.ReadData) And &HFF)
+        idv = idv & Hex00(clsDll.Ip(gOperationCode.ReadData) And &HFF)
+        clsDll.op(gOperationCode.WriteCommand, 255)
         Threading.Thread.Sleep(10)
         Return True
     End Function
@@ -616,40 +616,40 @@ Partial Friend Class ClassFlash
             End If
 
             '打开此CE片
-            clsDll.op(10, 1)
-            clsDll.op(35, MdFlash) 'Set CE Number
-            clsDll.op(10, 0)
-            clsDll.op(23, 255)
+            clsDll.op(gOperationCode.CEHigh, 1)
+            clsDll.op(gOperationCode.SetMd, MdFlash) 'Set CE Number
+            clsDll.op(gOperationCode.CEHigh, 0)
+            clsDll.op(gOperationCode.WriteCommand, 255)
 
 
             '写使能
-            clsDll.op(10, 1)
+            clsDll.op(gOperationCode.CEHigh, 1)
             Threading.Thread.Sleep(10)
-            clsDll.op(10, 0)
-            clsDll.op(23, &H6)
-            clsDll.op(10, 1)
+            clsDll.op(gOperationCode.CEHigh, 0)
+            clsDll.op(gOperationCode.WriteCommand, &H6)
+            clsDll.op(gOperationCode.CEHigh, 1)
 
             '写状态寄存器1保护
-            clsDll.op(10, 0)
-            clsDll.op(23, 31)
-            clsDll.op(23, &HA0)
+            clsDll.op(gOperationCode.CEHigh, 0)
+            clsDll.op(gOperationCode.WriteCommand, 31)
+            clsDll.op(gOperationCode.WriteCommand, &HA0)
             ' mSpiReg holds 16 bytes per CE. Byte 0 goes to the first register and byte 1 to the
             ' second, so it needs at least 16 * icem + 2 bytes.
-            clsDll.op(23, CInt(mSpiReg(16 * icem)))
-            clsDll.op(10, 1)
+            clsDll.op(gOperationCode.WriteCommand, CInt(mSpiReg(16 * icem)))
+            clsDll.op(gOperationCode.CEHigh, 1)
             Threading.Thread.Sleep(20)
-            clsDll.op(10, 0)
+            clsDll.op(gOperationCode.CEHigh, 0)
 
             ' Write enable is sent again here, so each register write gets its own.
-            clsDll.op(23, &H6)
-            clsDll.op(10, 1)
+            clsDll.op(gOperationCode.WriteCommand, &H6)
+            clsDll.op(gOperationCode.CEHigh, 1)
 
             '写状态寄存器2保护
-            clsDll.op(10, 0)
-            clsDll.op(23, 31)
-            clsDll.op(23, &HB0)
-            clsDll.op(23, CInt(mSpiReg(16 * icem + 1)))
-            clsDll.op(10, 1)
+            clsDll.op(gOperationCode.CEHigh, 0)
+            clsDll.op(gOperationCode.WriteCommand, 31)
+            clsDll.op(gOperationCode.WriteCommand, &HB0)
+            clsDll.op(gOperationCode.WriteCommand, CInt(mSpiReg(16 * icem + 1)))
+            clsDll.op(gOperationCode.CEHigh, 1)
 
         Next
 

@@ -24,9 +24,9 @@ Partial Friend Class ClassFlash
     ''' </summary>
     Private Function SpiNandReadSreg(ByVal d As Integer) As Boolean
 
-        clsDll.op(10, 1)
+        clsDll.op(gOperationCode.CEHigh, 1)
         ' This passes only site d's bit, in the same bit-per-site mask form as mRep.Md.
-        clsDll.op(35, 2 ^ d)
+        clsDll.op(gOperationCode.SetMd, 2 ^ d)
 
         Dim cmd As Byte = &H5 '
         ' DOSILICON parts are read with opcode 0Fh instead of 05h.
@@ -34,25 +34,25 @@ Partial Friend Class ClassFlash
             cmd = &HF
         End If
 
-        clsDll.op(10, 0)
-        clsDll.op(23, cmd)
+        clsDll.op(gOperationCode.CEHigh, 0)
+        clsDll.op(gOperationCode.WriteCommand, cmd)
 
-        clsDll.op(24, &HA0)
+        clsDll.op(gOperationCode.WriteAddress, &HA0)
         ' "And 255" keeps only the low byte of the value returned by Ip(22).
-        mSpiReg(16 * d) = clsDll.Ip(22) And 255 '读取寄存器
-        clsDll.op(10, 1)
+        mSpiReg(16 * d) = clsDll.Ip(gOperationCode.ReadData) And 255 '读取寄存器
+        clsDll.op(gOperationCode.CEHigh, 1)
 
-        clsDll.op(10, 0)
-        clsDll.op(23, cmd)
-        clsDll.op(24, &HB0)
-        mSpiReg(16 * d + 1) = clsDll.Ip(22) And 255 '读取寄存器
-        clsDll.op(10, 1)
+        clsDll.op(gOperationCode.CEHigh, 0)
+        clsDll.op(gOperationCode.WriteCommand, cmd)
+        clsDll.op(gOperationCode.WriteAddress, &HB0)
+        mSpiReg(16 * d + 1) = clsDll.Ip(gOperationCode.ReadData) And 255 '读取寄存器
+        clsDll.op(gOperationCode.CEHigh, 1)
 
-        clsDll.op(10, 0)
-        clsDll.op(23, cmd)
-        clsDll.op(24, &HC0)
-        mSpiReg(16 * d + 2) = clsDll.Ip(22) And 255 '读取寄存器
-        clsDll.op(10, 1)
+        clsDll.op(gOperationCode.CEHigh, 0)
+        clsDll.op(gOperationCode.WriteCommand, cmd)
+        clsDll.op(gOperationCode.WriteAddress, &HC0)
+        mSpiReg(16 * d + 2) = clsDll.Ip(gOperationCode.ReadData) And 255 '读取寄存器
+        clsDll.op(gOperationCode.CEHigh, 1)
 
         Return True
 
@@ -67,33 +67,33 @@ Partial Friend Class ClassFlash
 
         ' Resets the selected sites, clears A0h to 0, then writes B0Val to register B0Addr. It
         ' always returns True, because nothing is read back to confirm the unlock.
-        clsDll.op(10, 1)     '设置脱离编程状态
+        clsDll.op(gOperationCode.CEHigh, 1)     '设置脱离编程状态
 
-        clsDll.op(35, smd)
-        clsDll.op(10, 0)
-        clsDll.op(23, &HFF)     'Sreset
+        clsDll.op(gOperationCode.SetMd, smd)
+        clsDll.op(gOperationCode.CEHigh, 0)
+        clsDll.op(gOperationCode.WriteCommand, &HFF)     'Sreset
 
-        clsDll.op(10, 1)
+        clsDll.op(gOperationCode.CEHigh, 1)
         Thread.Sleep(10) '注意ms与us的区别
-        clsDll.op(10, 0)
-        clsDll.op(23, &H6)     'WEL
+        clsDll.op(gOperationCode.CEHigh, 0)
+        clsDll.op(gOperationCode.WriteCommand, &H6)     'WEL
 
-        clsDll.op(10, 1)
-        clsDll.op(10, 0)
-        clsDll.op(23, &H1F)     '
-        clsDll.op(23, &HA0)     'Cmd: Set REG
-        clsDll.op(24, &H0)     '取消保护 
-        clsDll.op(10, 1)
+        clsDll.op(gOperationCode.CEHigh, 1)
+        clsDll.op(gOperationCode.CEHigh, 0)
+        clsDll.op(gOperationCode.WriteCommand, &H1F)     '
+        clsDll.op(gOperationCode.WriteCommand, &HA0)     'Cmd: Set REG
+        clsDll.op(gOperationCode.WriteAddress, &H0)     '取消保护 
+        clsDll.op(gOperationCode.CEHigh, 1)
         Thread.Sleep(20)
 
-        clsDll.op(10, 0)
-        clsDll.op(23, &H6)     'WEN
-        clsDll.op(10, 1)
-        clsDll.op(10, 0)
-        clsDll.op(23, &H1F)     '
-        clsDll.op(23, B0Addr)     'Cmd: Set REG
-        clsDll.op(24, B0Val)     '取消保护 
-        clsDll.op(10, 1)
+        clsDll.op(gOperationCode.CEHigh, 0)
+        clsDll.op(gOperationCode.WriteCommand, &H6)     'WEN
+        clsDll.op(gOperationCode.CEHigh, 1)
+        clsDll.op(gOperationCode.CEHigh, 0)
+        clsDll.op(gOperationCode.WriteCommand, &H1F)     '
+        clsDll.op(gOperationCode.WriteCommand, B0Addr)     'Cmd: Set REG
+        clsDll.op(gOperationCode.WriteAddress, B0Val)     '取消保护 
+        clsDll.op(gOperationCode.CEHigh, 1)
 
         Return True
 
@@ -587,7 +587,7 @@ Partial Friend Class ClassFlash
         Dim ok As Boolean, q As Integer, i As Integer, b As Integer
         Dim lg As Integer = 10000
         Dim sp As gRes = clsDll.SetTimeout(mOpt.PulseNor, mOpt.TimeOutNor, lg)
-        clsDll.op(35, mRep.Md)
+        clsDll.op(gOperationCode.SetMd, mRep.Md)
 
         Dim adno As Integer = 2112
         Dim adpg As Integer = 8704

@@ -351,19 +351,19 @@ Partial Friend Class ClassFlash
 
     Private Function NandReadId(ByVal adno As Integer, ByRef idm As String, ByRef idv As String) As Boolean
         clsDll.op(20, 1)
-        clsDll.op(35, 2 ^ adno)
-        clsDll.op(23, &HFF)
+        clsDll.op(gOp.CMD_WORD, 2 ^ adno)
+        clsDll.op(gOp.CMD_CYCLE, &HFF)
         Thread.Sleep(10)
-        clsDll.op(23, &H90)
-        clsDll.op(24, &H0)
+        clsDll.op(gOp.CMD_CYCLE, &H90)
+        clsDll.op(gOp.DATA_CYCLE, &H0)
         ' Each value is masked to its low byte before CByte, so CByte never overflows. The first
         ' byte goes to idm, and the next four are appended in order to idv.
-        idm = Hex00(CByte(clsDll.Ip(22) And &HFF))
-        idv = Hex00(CByte(clsDll.Ip(22) And &HFF))
-        idv = idv & Hex00(CByte(clsDll.Ip(22) And &HFF))
-        idv = idv & Hex00(CByte(clsDll.Ip(22) And &HFF))
-        idv = idv & Hex00(CByte(clsDll.Ip(22) And &HFF))
-        clsDll.op(23, &HFF)
+        idm = Hex00(CByte(clsDll.Ip(gOp.DATA32_READ) And &HFF))
+        idv = Hex00(CByte(clsDll.Ip(gOp.DATA32_READ) And &HFF))
+        idv = idv & Hex00(CByte(clsDll.Ip(gOp.DATA32_READ) And &HFF))
+        idv = idv & Hex00(CByte(clsDll.Ip(gOp.DATA32_READ) And &HFF))
+        idv = idv & Hex00(CByte(clsDll.Ip(gOp.DATA32_READ) And &HFF))
+        clsDll.op(gOp.CMD_CYCLE, &HFF)
         Thread.Sleep(10)
         ' Always returns True; no failure is detected here.
         Return True
