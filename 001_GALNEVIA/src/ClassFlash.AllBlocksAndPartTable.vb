@@ -12,7 +12,7 @@ Partial Friend Class ClassFlash
 
         ReportStart("正在读取", "正在读取器件所有块 #" & mAppIni.AdNoOnce.ToString & " ...")
         Dim DA(0) As Long, RA(0) As Long, OA(0) As Long, AS_(0) As Long, SC(0) As Long
-        Dim p As Integer = 0, addLow As Long = 0, crcTotel As Long = 0, SC1 As Long = 0
+        Dim p As Integer = 0, addLow As Long = 0, crcTotal As Long = 0, SC1 As Long = 0
         Dim pageSize As Long, blockSize As Long, end_addr As Long, total_size As Long
         Dim oBlank As Boolean = False, oDirty As Boolean = False, isData As Boolean = False
         Dim bit1 As Integer, bit2 As Integer
@@ -47,7 +47,7 @@ Partial Friend Class ClassFlash
                 ReportAlarm("访问用户数据块区域: Block " & startBlock.ToString & " - " & endBlock.ToString & "（用户指定）", False)
             End If
 
-            crcTotel = 0
+            crcTotal = 0
 
             For block = startBlock To endBlock
                 ' Percent of the selected range. CInt rounds, so block 5 of 1024 reports 0.
@@ -132,7 +132,7 @@ Partial Friend Class ClassFlash
                     Else
                         SC1 = SizeBlock * 255
                     End If
-                    crcTotel = crcTotel + SC1
+                    crcTotal = crcTotal + SC1
                 End If
                 ' The five arrays grow by one after each block, so the last slot stays unused and
                 ' p is the number of blocks recorded.
@@ -154,11 +154,11 @@ Partial Friend Class ClassFlash
                     lines(i + 1) = Hex(DA(i)) & "," & Hex(RA(i)) & "," & Hex(OA(i)) & "," & Hex(SC(i)) & "," & Hex(AS_(i))
                 Next
                 sectionName = "ReadNand"
-                lines(0) = mDev.Manu & "," & mDev.Device & "," & sectionName & "," & p.ToString & "," & Hex(crcTotel)
+                lines(0) = mDev.Manu & "," & mDev.Device & "," & sectionName & "," & p.ToString & "," & Hex(crcTotal)
                 IO.File.WriteAllLines(mOpt.BufferPath & "\buffer" & SN.ToString & ".par", lines)
             End If
             '输出校验值
-            mOpt.ChecksumValue(SN) = HexCheckSum(SN, crcTotel, False)
+            mOpt.ChecksumValue(SN) = HexCheckSum(SN, crcTotal, False)
             txt = "缓冲区校验码 " & mOpt.ChecksumValue(SN)
             ReportAlarm(txt, False)
 
@@ -183,7 +183,7 @@ Partial Friend Class ClassFlash
 
         ReportStart("正在校验", "正在校验器件所有块 #" & mAppIni.AdNoOnce.ToString & " ...")
         Dim DA(mDev.Md - 1) As Long, RA(mDev.Md - 1) As Long, OA(mDev.Md - 1) As Long, AS_(mDev.Md - 1) As Long
-        Dim p As Integer, addLow As Long = 0, crcTotel As Long = 0, SC1 As Long = 0
+        Dim p As Integer, addLow As Long = 0, crcTotal As Long = 0, SC1 As Long = 0
         Dim pageSize As Long, blockSize As Long, end_addr As Long, total_size As Long
         Dim SN As Integer, page As Integer, block As Integer, PageNo As Integer, BlockNo As Integer, bNum As Integer
         Dim timeout As Integer = CInt(mOpt.PulseNand * mDev.SizeNandBlock(0) / 20000 + 3000)

@@ -399,7 +399,7 @@ again:
             End If
         End If
         ReDim mBBT(mDev.SizeNandBlockSum(0) * 8 - 1)
-        ReDim mBadBlcoks(7)
+        ReDim mBadBlocks(7)
         If bOk And mAppIni.CheckId Then
             bOk = CheckDevice(mAppIni.StopById)
             If bOk Then

@@ -177,7 +177,7 @@ next5:
                 If (mRep.Md And dd) = 0 Then GoTo next6
 
                 If (mBBT(ii * blockSum + jj) > 0) Then
-                    mBadBlcoks(ii) += 1
+                    mBadBlocks(ii) += 1
                     bbmd = bbmd Or dd
                 End If
 next6:

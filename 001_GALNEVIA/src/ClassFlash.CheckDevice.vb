@@ -170,7 +170,7 @@ L0:
                     ' nId picks the UID read method and also indexes aId for the report. Value 2
                     ' uses command 4Bh, 1 reads the OTP page, and anything else reads the OTP
                     ' cache and falls back to the page, counting that fallback in nc.
-                    ModuleOption.IsUidSuport(mDev.Device, mDev.Manu, nId)
+                    ModuleOption.IsUidSupport(mDev.Device, mDev.Manu, nId)
 
                     If nId = 2 Then
                         bOK = clsSpi.ReadUid_Comm4BH(md, SpiUid)

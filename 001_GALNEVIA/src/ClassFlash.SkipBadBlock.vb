@@ -14,7 +14,7 @@ Partial Friend Class ClassFlash
         Dim res As gRes = clsDll.SetTimeout(mOpt.PulseNand, mOpt.TimeOutNand, CInt(mOpt.PulseNand * SizeBlock / 20000 + 3000))
         res = clsDll.SetMd(MdFlash)
         Dim endBlock As Integer = If(mAppIni.AccessUserBlocks, mAppIni.UserBlockEnd, SizeBlockSum - 1)
-        Dim lines As New List(Of String), crcTotel As Long = 0, p As Integer = 0
+        Dim lines As New List(Of String), crcTotal As Long = 0, p As Integer = 0
         Dim BlockBuf(SizeBlock - 1) As Byte
         Try
             Using fw As New FileStream(mOpt.BufferPath & "\Buffer0.buf", FileMode.Create, FileAccess.Write)
@@ -33,14 +33,14 @@ Partial Friend Class ClassFlash
                     For Each b As Byte In BlockBuf
                         SC1 += b
                     Next
-                    crcTotel += SC1
+                    crcTotal += SC1
                     lines.Add(Hex(CLng(block) * SizeBlock) & "," & Hex(block) & "," & Hex(CLng(p) * SizeBlock) & "," & Hex(SizeBlock) & "," & Hex(SC1))
                     p += 1
                 Next
             End Using
-            lines.Insert(0, mDev.Manu & "," & mDev.Device & ",ReadNand," & p.ToString & "," & Hex(crcTotel))
+            lines.Insert(0, mDev.Manu & "," & mDev.Device & ",ReadNand," & p.ToString & "," & Hex(crcTotal))
             File.WriteAllLines(mOpt.BufferPath & "\buffer0.par", lines)
-            mOpt.ChecksumValue(0) = HexCheckSum(0, crcTotel)
+            mOpt.ChecksumValue(0) = HexCheckSum(0, crcTotal)
             ReportAlarm(Lang("缓冲区校验码 ", "Buffer checksum ") & mOpt.ChecksumValue(0), False)
             ReportSuccess(Lang("读取完成", "Read done"), Lang("已读取器件有效块共:", "Good blocks read: ") & p.ToString)
         Catch ex As Exception

@@ -7,7 +7,7 @@ Partial Friend Class ClassFlash
 
     Private mPsn(7) As String
     Private mBBT() As Byte
-    Private mBadBlcoks(7) As Integer
+    Private mBadBlocks(7) As Integer
 
     Private mParData00FF01(0) As Integer
 

@@ -453,7 +453,7 @@ Partial Public Class FormSetting
         Else
             If CheckBoxReadUid.Checked Then
                 TextMsg = "勾选了【" & CheckBoxReadUid.Text & "】，后续的检查器件操作将读取器件UID；如果确定所选器件有UID，可选此项值。请慎重选择与核对确认。"
-                If IsUidSuport(mDev.Device, "", 0) Then
+                If IsUidSupport(mDev.Device, "", 0) Then
                     TextMsg += "检测到当前选型支持读取器件UID (Unique ID in OTP Region)"
                 End If
                 If Not Msg(TextMsg, "【确定】勾选该项值吗？") Then
@@ -461,7 +461,7 @@ Partial Public Class FormSetting
                 End If
             Else
                 TextMsg = "不勾选【" & CheckBoxReadUid.Text & "】，后续的检查器件操作不读取器件UID，量产烧录操作不能判断器件UID是否重复！请慎重选择与核对确认。"
-                If IsUidSuport(mDev.Device, "", 0) Then
+                If IsUidSupport(mDev.Device, "", 0) Then
                     TextMsg += "检测到当前选型支持读取器件UID (Unique ID in OTP Region)"
                 End If
                 If Not Msg(TextMsg, "【确定】不勾选该项值吗？") Then

@@ -286,7 +286,7 @@ Partial Public Class FormSetting
 #End Region
 
 #Region "TTextBoxSetOtpAddr"
-    Private Sub TTextBoxSetOtpAddr_KeyPress(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles TextBoxSetOtpAddr.KeyPress
+    Private Sub TextBoxSetOtpAddr_KeyPress(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles TextBoxSetOtpAddr.KeyPress
         e.KeyChar = ModuleCommon.GetKeyCharHex(e.KeyChar)
     End Sub
 #End Region

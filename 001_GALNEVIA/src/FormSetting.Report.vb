@@ -169,7 +169,7 @@ Partial Public Class FormSetting
         Try
             ReadAppIni(False, mAppIni, mDev, mOpt, mAppIniFileName)
             With mAppIni
-                If IsUidSuport(mDev.Device, "", 0) Then .StopByCid = True Else
+                If IsUidSupport(mDev.Device, "", 0) Then .StopByCid = True Else
 
                 '-----------------------ini???
                 .UserBlockEnd = mDev.SizeNandBlockSum(0) - 1

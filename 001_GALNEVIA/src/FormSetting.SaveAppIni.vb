@@ -220,7 +220,7 @@ Partial Public Class FormSetting
                 If CheckBoxReadUid.Visible = True Then
                     If CheckBoxReadUid.Checked = False And CheckBoxCheckId.Checked = True Then
                         tStr = tStr & "不勾选【" & CheckBoxReadUid.Text & "】，后续的量产烧录操作不读取器件UID与判断器件UID是否重复！"
-                        If IsUidSuport(mDev.Device, "", 0) Then tStr = tStr & "检测到当前选型支持读取器件UID (Unique ID in OTP Region)"
+                        If IsUidSupport(mDev.Device, "", 0) Then tStr = tStr & "检测到当前选型支持读取器件UID (Unique ID in OTP Region)"
                         tStr = tStr & vbCrLf
                         tOkVisible = True ' Ok Reprogram
                     End If

@@ -641,7 +641,7 @@ Module ModuleOption
     ''' <param name="mode"></param>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Friend Function IsUidSuport(device As String, Optional manu As String = "", Optional ByRef mode As Integer = 0) As Boolean
+    Friend Function IsUidSupport(device As String, Optional manu As String = "", Optional ByRef mode As Integer = 0) As Boolean
         If manu <> "" Then
             ' mode is changed only when manu is given; other makers give 0.
             If manu = "WINBOND" Then mode = 1 Else If manu = "XTX" Then mode = 2 Else mode = 0

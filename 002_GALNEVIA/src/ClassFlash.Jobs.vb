@@ -402,7 +402,7 @@ Partial Class ClassFlash
         End If
         ReDim mBBT(mDev.SizeNandBlockSum(0) * 8 - 1)
         ' Eight entries, zeroed on each run.
-        ReDim mBadBlcoks(7)
+        ReDim mBadBlocks(7)
 
         If isOk And mAppIni.CheckId Then   'Check ID
             isOk = CheckIdNand(mAppIni.StopById)

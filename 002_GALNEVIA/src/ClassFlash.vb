@@ -4,7 +4,7 @@ Partial Friend Class ClassFlash
     Private mSpiReg(63) As Byte
     Private mIdm(7), mIdv(7), mPsn(7) As String
     Private mBBT() As Byte
-    Private mBadBlcoks(7) As Integer
+    Private mBadBlocks(7) As Integer
     Private mParData00FF01(0) As Integer
     Private mPar As UP2013Module.ModuleDLL.gPartStructure
     Private mParCountArea(4) As Integer

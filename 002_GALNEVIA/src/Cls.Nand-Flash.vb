@@ -44,7 +44,7 @@ Partial Class ClassFlash
                     ' Table index is socket * blocks per chip + block. Example: 1024 blocks,
                     ' socket 2, block 5 gives 2053.
                     If mBBT(mIDN * mMaxBlock + bn) > 0 Then
-                        mBadBlcoks(mIDN) += 1
+                        mBadBlocks(mIDN) += 1
                         mErr = mErr Or (cb)
                     End If
                 End If

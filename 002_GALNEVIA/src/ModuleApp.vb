@@ -376,7 +376,7 @@ Module ModuleApp
                 End If
 
                 ' Under Option Compare Text these name tests ignore case. Plain SpiNAND builds
-                ' never check the UID, UID builds always do, and others ask IsUidSuport for the
+                ' never check the UID, UID builds always do, and others ask IsUidSupport for the
                 ' device. StopById follows CheckUid.
                 If gcAppName = "SpiNAND" Or gcAppName = "SpiNAND_EraseLast" Then
                     a.CheckUid = False
@@ -385,7 +385,7 @@ Module ModuleApp
                     a.CheckUid = True
                     a.StopById = True
                 Else
-                    a.CheckUid = ModuleOption.IsUidSuport(dev.Device, "", 0)
+                    a.CheckUid = ModuleOption.IsUidSupport(dev.Device, "", 0)
                     a.StopById = a.CheckUid
                 End If
             End If

@@ -582,7 +582,7 @@ Module ModuleOption
         Return 0
     End Function
 
-    Friend Function IsUidSuport(ByVal device As String, Optional manu As String = "", Optional ByRef mode As Integer = 0) As Boolean
+    Friend Function IsUidSupport(ByVal device As String, Optional manu As String = "", Optional ByRef mode As Integer = 0) As Boolean
         '是否支持UID码
         '0:Hynix; 1:Winbond; 2:不支持的其他
         If manu <> "" Then
