@@ -90,7 +90,8 @@ Partial Public Class FormSetting
             mAppIni.WriteBlankPage = CheckBoxWriteBlankPage.Checked
         End If
 
-        ' These texts are parsed with Val, so an empty entry gives 0 here and CheckAppIni reports it.
+        ' These texts are parsed with Val, so an empty entry gives 0 here instead of throwing.
+        ' CheckAppIni refuses an empty good-block range or user-block end.
         mAppIni.UserBlockStart = Val(ComboUserBlockStart.Text)
         mAppIni.UserBlockEnd = Val(ComboUserBlockEnd.Text)
         mAppIni.GoodBlockStart(0) = Val(ComboGoodBlockStart.Text)
