@@ -248,6 +248,7 @@ Partial Friend Class ClassFlash
 
 
                     ReDim BitData(64 - 1)
+                    ok = (clsDll.CheckNandBadBlock(Pg, i, BPAGE, BLOCKSIZE, PAGESIZE, ADDR_BB, Md, BitData) = gRes.gResOK)
                     If Not ok Then
                         mRep.Md = 0
                         ReportError("操作停止", "检测坏块失败(EC02)") : Return False
@@ -332,6 +333,7 @@ Partial Friend Class ClassFlash
 
 
                     ReDim BitData(64 - 1)
+                    clsDll.CheckNandBadBlock(Pg, i, BPAGE, BLOCKSIZE, PAGESIZE, ADDR_BB, Md, BitData)
                     For z = 0 To i - 1
                         dvNo(d) = Pg + z
                         If ((BitData(z) And Md) = 0 And mBBT((d * BLOCKnBLOCKSUM) + dvNo(d)) = 0) Then
