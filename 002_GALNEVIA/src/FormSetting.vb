@@ -318,8 +318,8 @@ Partial Public Class FormSetting
 
     ''' <summary>
     ''' Writes the controls back to mAppIni using the same mode split as DisplayAppIni, and sets
-    ''' mProNo to the chosen index. The numeric combo texts must hold integers, since CInt throws on
-    ''' empty or non-numeric text.
+    ''' mProNo to the chosen index. The numeric combo texts are read with Val, so an empty one gives 0
+    ''' here; CheckAppIni then refuses it.
     ''' </summary>
     Private Sub SaveAppIni()
         If InStr(mShowType, "MassProgram", CompareMethod.Text) > 0 Or InStr(mShowType, "AutoProgram", CompareMethod.Text) > 0 Or InStr(mShowType, "Setting", CompareMethod.Text) > 0 Then
@@ -402,25 +402,25 @@ Partial Public Class FormSetting
             mAppIni.WriteBlankBlock = CheckBoxWriteBlankBlock.Checked
             mAppIni.WriteBlankPage = CheckBoxWriteBlankPage.Checked
         End If
-        mAppIni.UserBlockStart = CInt(ComboUserBlockStart.Text)
-        mAppIni.UserBlockEnd = CInt(ComboUserBlockEnd.Text)
-        mAppIni.GoodBlockStart(0) = CInt(ComboGoodBlockStart.Text)
-        mAppIni.GoodBlockEnd(0) = CInt(ComboGoodBlockEnd.Text)
+        mAppIni.UserBlockStart = Val(ComboUserBlockStart.Text)
+        mAppIni.UserBlockEnd = Val(ComboUserBlockEnd.Text)
+        mAppIni.GoodBlockStart(0) = Val(ComboGoodBlockStart.Text)
+        mAppIni.GoodBlockEnd(0) = Val(ComboGoodBlockEnd.Text)
         ' "Each byte" is stored as address -1.
         If ComboBadBlockMarkAddr.Text = "Each byte" Then
             mAppIni.BadBlockMarkAddr = -1
         Else
-            mAppIni.BadBlockMarkAddr = CInt(ComboBadBlockMarkAddr.Text)
+            mAppIni.BadBlockMarkAddr = Val(ComboBadBlockMarkAddr.Text)
         End If
         If ComboBadBlockMarkValue.Text = "Non-FF" Then
             mAppIni.BadBlockMarkValue = -1
         Else
-            mAppIni.BadBlockMarkValue = Convert.ToInt32(ComboBadBlockMarkValue.Text, 16)
+            mAppIni.BadBlockMarkValue = Val("&H" & ComboBadBlockMarkValue.Text)
         End If
-        mAppIni.BadBlockMaxCound = CInt(ComboBadBlockMaxCound.Text)
+        mAppIni.BadBlockMaxCound = Val(ComboBadBlockMaxCound.Text)
         mAppIni.BadBlockMaxByPart = CheckBoxBadBlockMaxByPart.Checked
-        mAppIni.SwBit = CInt(ComboSwBit.Text)
-        mAppIni.SwByte = CInt(ComboSwByte.Text)
+        mAppIni.SwBit = Val(ComboSwBit.Text)
+        mAppIni.SwByte = Val(ComboSwByte.Text)
 
         mAppIni.IntEccEnable = CheckBoxIntEccEnable.Checked
         mAppIni.IntEccMode = ComboBoxIntEccMode.SelectedIndex
@@ -451,6 +451,15 @@ Partial Public Class FormSetting
                     mErr = "没有选择烧录流程！" & vbCrLf & "请重新选择..."
                 End If
             End If
+        End If
+        If mErr = "" Then
+            ' Each numeric field must hold a number; an empty one is refused, not saved as 0.
+            If Not IsNumeric(ComboUserBlockStart.Text) Or Not IsNumeric(ComboUserBlockEnd.Text) Then mErr = "设置错误在 [" & LabelUserBlock.Text & "]！" & vbCrLf & "请重新输入有效值..."
+            If Not IsNumeric(ComboGoodBlockStart.Text) Or Not IsNumeric(ComboGoodBlockEnd.Text) Then mErr = "设置错误在 [" & LabelGoodBlocks.Text & "]！" & vbCrLf & "请重新输入有效值..."
+            If ComboBadBlockMarkAddr.Text <> "Each byte" And Not IsNumeric(ComboBadBlockMarkAddr.Text) Then mErr = "设置错误在 [" & LabelBadBlockMarkAddr.Text & "]！" & vbCrLf & "请重新输入有效值..."
+            If ComboBadBlockMarkValue.Text <> "Non-FF" And Not IsNumeric("&H" & ComboBadBlockMarkValue.Text) Then mErr = "设置错误在 [" & LabelBadBlockMarkValue.Text & "]！" & vbCrLf & "请重新输入有效值..."
+            If Not IsNumeric(ComboBadBlockMaxCound.Text) Then mErr = "设置错误在 [" & LabelBadBlockMaxCound.Text & "]！" & vbCrLf & "请重新输入有效值..."
+            If Not IsNumeric(ComboSwBit.Text) Or Not IsNumeric(ComboSwByte.Text) Then mErr = "设置错误在 [" & LabelSw.Text & "]！" & vbCrLf & "请重新输入有效值..."
         End If
         If mErr = "" Then
             If CheckBoxStopByGoodBlocks.Checked Then

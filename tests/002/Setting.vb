@@ -26,6 +26,19 @@ Public Class SettingTests
     End Sub
 
     <Fact>
+    Public Sub AnEmptyFieldIsRefusedWithTheSettingError()
+        Dim d As New Dialog("AutoProgram")
+        Dim stillOpen As Boolean
+        d.Run(Sub(x) x.Find(Of ComboBox)("ComboUserBlockStart").Text = "",
+              Sub(x) x.Click("ButtonOk"),
+              Sub(x) stillOpen = x.Form.Visible)
+        Assert.True(stillOpen)
+        Assert.False(d.Ok)
+        Assert.Contains(d.Boxes, Function(b) b.Contains("设置错误在"))
+        Assert.False(File.Exists(d.IniFile))
+    End Sub
+
+    <Fact>
     Public Sub CancelClosesWithoutWriting()
         Dim d As New Dialog("AutoProgram")
         d.Run(Sub(x) x.Find(Of ComboBox)("ComboBadBlockMaxCound").Text = "5", Sub(x) x.Click("ButtonCancel"))
