@@ -91,16 +91,16 @@ Partial Public Class FormSetting
         End If
 
         ' These texts are parsed with Val, so an empty entry gives 0 here instead of throwing.
-        ' CheckAppIni refuses an empty good-block range or user-block end.
+        ' CheckAppIni refuses an empty good-block range, user-block end, mark or count.
         mAppIni.UserBlockStart = Val(ComboUserBlockStart.Text)
         mAppIni.UserBlockEnd = Val(ComboUserBlockEnd.Text)
         mAppIni.GoodBlockStart(0) = Val(ComboGoodBlockStart.Text)
         mAppIni.GoodBlockEnd(0) = Val(ComboGoodBlockEnd.Text)
-        ' -1 is the stored marker for "Each byte" and for "Non-FF". Any other text must parse as a
-        ' number.
-        If ComboBadBlockMarkAddr.Text = "Each byte" Then mAppIni.BadBlockMarkAddr = -1 Else mAppIni.BadBlockMarkAddr = CInt(ComboBadBlockMarkAddr.Text)
-        If ComboBadBlockMarkValue.Text = "Non-FF" Then mAppIni.BadBlockMarkValue = -1 Else mAppIni.BadBlockMarkValue = Convert.ToInt32(ComboBadBlockMarkValue.Text, 16)
-        mAppIni.BadBlockMaxCound = CInt(ComboBadBlockMaxCound.Text)
+        ' -1 is the stored marker for "Each byte" and for "Non-FF". Any other text is read as a
+        ' number, the mark value as hex.
+        If ComboBadBlockMarkAddr.Text = "Each byte" Then mAppIni.BadBlockMarkAddr = -1 Else mAppIni.BadBlockMarkAddr = Val(ComboBadBlockMarkAddr.Text)
+        If ComboBadBlockMarkValue.Text = "Non-FF" Then mAppIni.BadBlockMarkValue = -1 Else mAppIni.BadBlockMarkValue = Val("&H" & ComboBadBlockMarkValue.Text)
+        mAppIni.BadBlockMaxCound = Val(ComboBadBlockMaxCound.Text)
         mAppIni.BadBlockMaxByPart = CheckBoxBadBlockMaxByPart.Checked
         mAppIni.SwBit = Val(TextBoxSwBit.Text)
         mAppIni.SwByte = Val(TextBoxSwByte.Text)
@@ -117,10 +117,10 @@ Partial Public Class FormSetting
         If InStr(gcAppName, "SpiNAND_UID_KEY_OTP_PRT_LANSATIA") > 0 Then
             mAppIni.AccessOtp = CheckBoxAccessOtp.Checked
             mAppIni.SetOtpMode = ComboBoxSetOtpMode.SelectedIndex
-            ' The OTP key text is parsed as hex. Address and size are parsed as decimal with CInt.
+            ' The OTP key and address texts are parsed as hex, as they are shown; the size as decimal.
             mAppIni.SetOtpKey = ArrByteFromStrHex(TextBoxSetOtpKey.Text, "", 0, 0, False)
-            mAppIni.SetOtpAddr = CInt(TextBoxSetOtpAddr.Text)
-            mAppIni.SetOtpSize = CInt(TextBoxSetOtpSize.Text)
+            mAppIni.SetOtpAddr = Val("&H" & TextBoxSetOtpAddr.Text)
+            mAppIni.SetOtpSize = Val(TextBoxSetOtpSize.Text)
             mAppIni.SetOtpLock = CheckBoxSetOtpLock.Checked
         End If
 
@@ -161,6 +161,11 @@ Partial Public Class FormSetting
                     tStr = "设置错误在 [" & CheckBoxVerify.Text & "]！" & vbCrLf & "没有选择【检测坏块】！" & vbCrLf & "请重新选择..."
                 End If
             End If
+        End If
+        If tStr = "" And mOnceSave Then
+            ' An empty mark or count field is refused, not saved as 0.
+            If (ComboBadBlockMarkAddr.Text <> "Each byte" And Not IsNumeric(ComboBadBlockMarkAddr.Text)) Or (ComboBadBlockMarkValue.Text <> "Non-FF" And Not IsNumeric("&H" & ComboBadBlockMarkValue.Text)) Then tStr = "设置错误在【" & LabelBadBlockMark.Text & "】！" & vbCrLf & "请重新输入有效值与核对确认..."
+            If Not IsNumeric(ComboBadBlockMaxCound.Text) Then tStr = "设置错误在【" & LabelBadBlockMaxCound.Text & "】！" & vbCrLf & "请重新输入有效值与核对确认..."
         End If
         If tStr = "" And mOnceSave Then
             If CheckBoxStopByGoodBlocks.Checked Then

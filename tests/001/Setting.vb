@@ -38,6 +38,14 @@ Public Class SettingTests
         Assert.True(stillOpen)
         Assert.False(d.Ok)
         Assert.Contains(d.Boxes, Function(b) b.Contains("设置错误在"))
+        ' An empty count is refused too, not read as a number.
+        d = New Dialog("AutoProgram")
+        d.Answer = DialogResult.Cancel
+        d.Run(Sub(x) x.Find(Of ComboBox)("ComboBadBlockMaxCound").Text = "",
+              Sub(x) x.Click("ButtonOk"),
+              Sub(x) stillOpen = x.Form.Visible)
+        Assert.True(stillOpen)
+        Assert.Contains(d.Boxes, Function(b) b.Contains("设置错误在"))
     End Sub
 
     <Fact>
