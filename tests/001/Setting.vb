@@ -28,24 +28,21 @@ Public Class SettingTests
 
     <Fact>
     Public Sub AnEmptyBlockFieldIsRefusedWithTheSettingError()
-        Dim d As New Dialog("AutoProgram")
-        Dim stillOpen As Boolean
-        d.Answer = DialogResult.Cancel
-        d.Run(Sub(x) x.Find(Of CheckBox)("CheckBoxStopByGoodBlocks").Checked = True,
-              Sub(x) x.Find(Of ComboBox)("ComboGoodBlockEnd").Text = "",
-              Sub(x) x.Click("ButtonOk"),
-              Sub(x) stillOpen = x.Form.Visible)
-        Assert.True(stillOpen)
-        Assert.False(d.Ok)
-        Assert.Contains(d.Boxes, Function(b) b.Contains("设置错误在"))
-        ' An empty count is refused too, not read as a number.
-        d = New Dialog("AutoProgram")
-        d.Answer = DialogResult.Cancel
-        d.Run(Sub(x) x.Find(Of ComboBox)("ComboBadBlockMaxCound").Text = "",
-              Sub(x) x.Click("ButtonOk"),
-              Sub(x) stillOpen = x.Form.Visible)
-        Assert.True(stillOpen)
-        Assert.Contains(d.Boxes, Function(b) b.Contains("设置错误在"))
+        ' An empty good-block end, and an empty count: neither is read as a number.
+        For Each change As Action(Of Dialog) In {
+                Sub(x As Dialog)
+                    x.Find(Of CheckBox)("CheckBoxStopByGoodBlocks").Checked = True
+                    x.Find(Of ComboBox)("ComboGoodBlockEnd").Text = ""
+                End Sub,
+                Sub(x As Dialog) x.Find(Of ComboBox)("ComboBadBlockMaxCound").Text = ""}
+            Dim d As New Dialog("AutoProgram")
+            Dim stillOpen As Boolean
+            d.Answer = DialogResult.Cancel
+            d.Run(change, Sub(x) x.Click("ButtonOk"), Sub(x) stillOpen = x.Form.Visible)
+            Assert.True(stillOpen)
+            Assert.False(d.Ok)
+            Assert.Contains(d.Boxes, Function(b) b.Contains("设置错误在"))
+        Next
     End Sub
 
     <Fact>

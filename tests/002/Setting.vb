@@ -13,29 +13,21 @@ Public Class SettingTests
 
     <Fact>
     Public Sub ARefusedValueKeepsTheFormOpenAndWritesNothing()
-        Dim d As New Dialog("AutoProgram")
-        Dim stillOpen As Boolean
-        d.Run(Sub(x) x.Find(Of CheckBox)("CheckBoxStopByBadBlockCount").Checked = True,
-              Sub(x) x.Find(Of ComboBox)("ComboBadBlockMaxCound").Text = "100",
-              Sub(x) x.Click("ButtonOk"),
-              Sub(x) stillOpen = x.Form.Visible)
-        Assert.True(stillOpen)
-        Assert.False(d.Ok)
-        Assert.Contains(d.Boxes, Function(b) b.Contains("设置错误在"))
-        Assert.False(File.Exists(d.IniFile))
-    End Sub
-
-    <Fact>
-    Public Sub AnEmptyFieldIsRefusedWithTheSettingError()
-        Dim d As New Dialog("AutoProgram")
-        Dim stillOpen As Boolean
-        d.Run(Sub(x) x.Find(Of ComboBox)("ComboUserBlockStart").Text = "",
-              Sub(x) x.Click("ButtonOk"),
-              Sub(x) stillOpen = x.Form.Visible)
-        Assert.True(stillOpen)
-        Assert.False(d.Ok)
-        Assert.Contains(d.Boxes, Function(b) b.Contains("设置错误在"))
-        Assert.False(File.Exists(d.IniFile))
+        ' Too many bad blocks, and an empty field, which is refused rather than read as 0.
+        For Each change As Action(Of Dialog) In {
+                Sub(x As Dialog)
+                    x.Find(Of CheckBox)("CheckBoxStopByBadBlockCount").Checked = True
+                    x.Find(Of ComboBox)("ComboBadBlockMaxCound").Text = "100"
+                End Sub,
+                Sub(x As Dialog) x.Find(Of ComboBox)("ComboUserBlockStart").Text = ""}
+            Dim d As New Dialog("AutoProgram")
+            Dim stillOpen As Boolean
+            d.Run(change, Sub(x) x.Click("ButtonOk"), Sub(x) stillOpen = x.Form.Visible)
+            Assert.True(stillOpen)
+            Assert.False(d.Ok)
+            Assert.Contains(d.Boxes, Function(b) b.Contains("设置错误在"))
+            Assert.False(File.Exists(d.IniFile))
+        Next
     End Sub
 
     <Fact>
